@@ -221,7 +221,7 @@ Partial Module main
                     End If
 
                     sAll.AppendLine("</p>")
-                    If sPath.EndsWith(":\") Then
+                    If sPath.EndsWith(":\") Or di.Parent Is Nothing Then
                         sAll.AppendLine("<p><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('')" & Chr(34) & ">" & sIconUp + "</a></p>")
                     Else
                         If sCurrentSearch.Length = 0 Then

@@ -511,6 +511,7 @@ Partial Module main
         sTempName = sTempName.Replace("?", "¿")
         sTempName = sTempName.Replace("_", "@uLine@")
         sTempName = sTempName.Replace("\", "_")
+        sTempName = sTempName.Replace("/", "_")
         sTempName = sTempName.Replace(":", "_")
         If sTempName = "" Then sTempName = "@ROOT"
         Return sTempName

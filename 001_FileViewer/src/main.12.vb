@@ -297,7 +297,7 @@ Partial Module main
         sb.AppendLine("</HTML>")
 
         ' The executable's file name without its directory, for example "FileViewer.exe".
-        Dim sFileName As String = System.Reflection.Assembly.GetExecutingAssembly.Location.Substring(System.Reflection.Assembly.GetExecutingAssembly.Location.ToString.LastIndexOf("\") + 1)
+        Dim sFileName As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         ' Gives sTempPath & "FileViewer.hta". sTempPath is joined directly, so it must end with a
         ' path separator. FileMode.Create truncates, so each call overwrites the same page.
         Dim sTmpFileName As String = sTempPath & sFileName.Substring(0, sFileName.LastIndexOf(".")) & ".hta"

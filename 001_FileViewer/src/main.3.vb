@@ -83,7 +83,7 @@ Partial Module main
 
 
         ' Bild speichern
-        sFilename = sPath + "\" + "nopic.png"
+        sFilename = Path.Combine(sPath, "nopic.png")
         If Not File.Exists(sFilename) Then
             ' Copying into a new Bitmap and saving with ImageFormat.Png writes a PNG whatever
             ' format the resource was stored in.
@@ -92,154 +92,154 @@ Partial Module main
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "drivew.png"
+        sFilename = Path.Combine(sPath, "drivew.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.drivew)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "driveb.png"
+        sFilename = Path.Combine(sPath, "driveb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.driveb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "dirw.png"
+        sFilename = Path.Combine(sPath, "dirw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.dirw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "dirb.png"
+        sFilename = Path.Combine(sPath, "dirb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.dirb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "upw.png"
+        sFilename = Path.Combine(sPath, "upw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.upw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "upb.png"
+        sFilename = Path.Combine(sPath, "upb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.upb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "tw.png"
+        sFilename = Path.Combine(sPath, "tw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.tw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "tb.png"
+        sFilename = Path.Combine(sPath, "tb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.tb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "sw.png"
+        sFilename = Path.Combine(sPath, "sw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.sw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "sb.png"
+        sFilename = Path.Combine(sPath, "sb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.sb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "vw.png"
+        sFilename = Path.Combine(sPath, "vw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.vw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "vb.png"
+        sFilename = Path.Combine(sPath, "vb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.vb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "pw.png"
+        sFilename = Path.Combine(sPath, "pw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.pw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "pb.png"
+        sFilename = Path.Combine(sPath, "pb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.pb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "ew.png"
+        sFilename = Path.Combine(sPath, "ew.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.ew)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "eb.png"
+        sFilename = Path.Combine(sPath, "eb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.eb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "lw.png"
+        sFilename = Path.Combine(sPath, "lw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.lw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "lb.png"
+        sFilename = Path.Combine(sPath, "lb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.lb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "nw.png"
+        sFilename = Path.Combine(sPath, "nw.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.nw)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "nb.png"
+        sFilename = Path.Combine(sPath, "nb.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.nb)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "lnk.png"
+        sFilename = Path.Combine(sPath, "lnk.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.lnk)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)
             End Using
         End If
         ' Bild speichern
-        sFilename = sPath + "\" + "luft.png"
+        sFilename = Path.Combine(sPath, "luft.png")
         If Not File.Exists(sFilename) Then
             Using fx As New Bitmap(My.Resources.luft)
                 fx.Save(sFilename, System.Drawing.Imaging.ImageFormat.Png)

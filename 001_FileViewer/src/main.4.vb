@@ -201,7 +201,7 @@ Partial Module main
             If Char.IsLetterOrDigit(c) Then
                 r.Append(c)
             Else
-                r.Append("\u" & Convert.ToInt32(c).ToString("X4"))
+                r.Append("\u" & System.Convert.ToInt32(c).ToString("X4"))
             End If
         Next
         Return r.ToString()

@@ -138,7 +138,7 @@ Partial Module main
         ' The loop ends in one of two ways. Either a folder with options.ini was found (bOption
         ' stays False), or the drive root was reached (bOption is True).
         While File.Exists(dirInfo.FullName & "\options.ini") = False
-            If dirInfo.FullName.EndsWith(":\") Then
+            If dirInfo.FullName.EndsWith(":\") Or dirInfo.Parent Is Nothing Then
                 'eben kein options File gefunden
                 If File.Exists(sMyPath & dirInfo.FullName.ToLower.Replace(":\", "") & ".ini") Then
                     GetFolderInfo(sMyPath & dirInfo.FullName.ToLower.Replace(":\", "") & ".ini")
@@ -176,7 +176,7 @@ Partial Module main
     '-----------------------------------------------------------------------
     Private Sub WriteHeader(ByRef sb As StringBuilder, ByVal sPath As String, ByVal hinfo As headerInfo, ByVal bFullScript As Boolean)
 
-        Dim sNameHTA As String = System.Reflection.Assembly.GetExecutingAssembly().Location.Substring(Reflection.Assembly.GetExecutingAssembly().Location.ToString.LastIndexOf("\") + 1)
+        Dim sNameHTA As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         Dim sAppName As String = AppDomain.CurrentDomain.BaseDirectory & sNameHTA.Substring(0, sNameHTA.LastIndexOf(".")) & ".txt"
         Dim sHeaderText As String
         Dim sTemp As String
@@ -409,7 +409,7 @@ Partial Module main
         sb.AppendLine("</BODY>")
         sb.AppendLine("</HTML>")
 
-        Dim sName As String = System.Reflection.Assembly.GetExecutingAssembly().Location.Substring(Reflection.Assembly.GetExecutingAssembly().Location.ToString.LastIndexOf("\") + 1)
+        Dim sName As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         ' The help page is named after the assembly with an .hta extension in sTempPath.
         ' FileMode.Create truncates it each time, so the seek to the end lands at position 0.
         Dim sFilename As String = sTempPath & sName.Substring(0, sName.LastIndexOf(".")) & ".hta"

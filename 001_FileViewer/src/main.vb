@@ -16,11 +16,9 @@ Partial Module main
     Private sFolderTitle As String
 
     ''' <summary>
-    ''' Keeps only the text after the last backslash of the assembly location, e.g.
-    ''' C:\Tools\main.exe gives main.exe. With no backslash, LastIndexOf returns -1, the start
-    ''' becomes 0 and the whole location is kept.
+    ''' Keeps only the file name of the assembly location, e.g. C:\Tools\main.exe gives main.exe.
     ''' </summary>
-    Private sMyName As String = System.Reflection.Assembly.GetExecutingAssembly().Location.Substring(System.Reflection.Assembly.GetExecutingAssembly().Location.ToString.LastIndexOf("\") + 1) 'Eigener EXE-Name
+    Private sMyName As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location) 'Eigener EXE-Name
     Private sMyPath As String = System.AppDomain.CurrentDomain.BaseDirectory 'Eigener Verzeichnisname
     ''' <summary>
     ''' One Process instance is created when the module initializes and stays in this field unless

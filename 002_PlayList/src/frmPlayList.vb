@@ -9,7 +9,7 @@ Public Class frmPlayList
     ''' </summary>
     Public bEnde As Boolean = False
 
-    Dim sNowPlayingFile As String = "D:\Temp\current.txt"
+    Dim sNowPlayingFile As String = My.Settings.NowPlayingFile
 
     Dim sTempFile As String = ""
     Dim sOptionFile As String = ""
@@ -233,6 +233,9 @@ Public Class frmPlayList
             LoadCurrentFile()
 
             Dim fiCur As New IO.FileInfo(sNowPlayingFile)
+            ' Mono keeps the filter of a watcher that already runs, so it is stopped before the
+            ' new path and filter are set and started again below.
+            FileSystemWatcher1.EnableRaisingEvents = False
             FileSystemWatcher1.Path = fiCur.Directory.FullName
             FileSystemWatcher1.NotifyFilter = IO.NotifyFilters.LastWrite
             FileSystemWatcher1.Filter = fiCur.Name

@@ -61,7 +61,7 @@ Module StartupModule
     End Function
 
     Private Sub GoDir(ByVal path As String)
-        Dim sAppName As String = Reflection.Assembly.GetExecutingAssembly.Location.Substring(Reflection.Assembly.GetExecutingAssembly.Location.ToString.LastIndexOf("\") + 1)
+        Dim sAppName As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         Dim sFileName As String
         Dim Match As String = ""
         Dim q As String
