@@ -1,0 +1,107 @@
+Imports System.IO
+Imports System.Threading
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' One test's copy of the suite: the output folder copied to Dir/app with its own FileViewer.ini
+''' (Temp folder Dir/Temp) and PlayList setting (Dir/Temp/current.txt). Programs start as their
+''' callers start them, under Mono with MONO_IOMAP=all, and the stand-ins record into Dir/record.txt.
+''' </summary>
+Public Class Suite
+    Implements IDisposable
+
+    Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "suite-tests", Guid.NewGuid().ToString("N"))
+    Public ReadOnly App As String = Path.Combine(Dir, "app")
+    Public ReadOnly Temp As String = Path.Combine(Dir, "Temp")
+    Public ReadOnly Data As String = Path.Combine(Dir, "data")
+    Public ReadOnly Record As String = Path.Combine(Dir, "record.txt")
+    Public ReadOnly Ini As String = Path.Combine(App, "FileViewer.ini")
+    Private ReadOnly oStarted As New List(Of Process)
+
+    Public Shared ReadOnly Hosts() As String = {"mshta", "vlc", "notepad", "mspaint", "gimp"}
+
+    Public Sub New(Optional ByVal bWithIni As Boolean = True)
+        Dim sBin As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin"))
+        Directory.CreateDirectory(App)
+        Directory.CreateDirectory(Data)
+        For Each f As String In Directory.GetFiles(sBin)
+            File.Copy(f, Path.Combine(App, Path.GetFileName(f)))
+        Next
+        If bWithIni Then
+            Directory.CreateDirectory(Temp)
+            File.WriteAllText(Ini, "[options]" & vbCrLf & "StandardFolder=" & vbCrLf & "CurrentPath=" & vbCrLf & "OldPath=" & vbCrLf &
+                "Title=Start" & vbCrLf & "BackGroundImage=no" & vbCrLf & "TextColor=black" & vbCrLf & "BackGroundColor=white" & vbCrLf &
+                "Temp=" & Temp & vbCrLf & "Gimp=/Programme/GIMP/gimp.exe" & vbCrLf & vbCrLf & "[root]" & vbCrLf &
+                "RootBackGroundImage=no" & vbCrLf & "RootBackGroundColor=red" & vbCrLf & "RootTextColor=black" & vbCrLf & vbCrLf & "[html]" & vbCrLf)
+        End If
+        Dim sConfig As String = Path.Combine(App, "PlayList.exe.config")
+        File.WriteAllText(sConfig, File.ReadAllText(sConfig).Replace("D:\Temp\current.txt", Path.Combine(Temp, "current.txt")))
+    End Sub
+
+    ''' <summary>Starts App/exe with its arguments and returns at once.</summary>
+    Public Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
+        Dim p As New Process
+        p.StartInfo.FileName = "mono"
+        p.StartInfo.Arguments = """" & Path.Combine(App, sExe) & """ " & sArgs
+        p.StartInfo.UseShellExecute = False
+        p.StartInfo.WorkingDirectory = Dir
+        p.StartInfo.EnvironmentVariables("MONO_IOMAP") = "all"
+        p.StartInfo.EnvironmentVariables("STANDIN_RECORD") = Record
+        p.Start()
+        oStarted.Add(p)
+        Return p
+    End Function
+
+    ''' <summary>Runs App/exe with its arguments to its end.</summary>
+    Public Sub Run(ByVal sExe As String, ByVal sArgs As String)
+        Dim p As Process = Start(sExe, sArgs)
+        Assert.True(p.WaitForExit(60000), sExe & " " & sArgs & " did not end")
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next window with this title, in the background: types each text given (a
+    ''' "{Name}" is pressed as that key instead) and presses Return.
+    ''' </summary>
+    Public Shared Sub Answer(ByVal sTitle As String, ParamArray aKeys() As String)
+        Dim sArgs As String = "search --sync --onlyvisible --limit 1 --name ""^" & sTitle & "$"" windowfocus --sync %1 sleep 0.5"
+        For Each k As String In aKeys
+            If k.StartsWith("{") Then
+                sArgs &= " key " & k.Trim("{"c, "}"c)
+            Else
+                sArgs &= " type """ & k & """"
+            End If
+        Next
+        Process.Start("xdotool", sArgs & " key Return").Dispose()
+    End Sub
+
+    ''' <summary>The stand-ins' record: one line "name arguments" for each start.</summary>
+    Public Function Recorded() As String
+        For i As Integer = 1 To 20
+            If File.Exists(Record) Then Exit For
+            Thread.Sleep(250)
+        Next
+        Return If(File.Exists(Record), File.ReadAllText(Record), "")
+    End Function
+
+    ''' <summary>Waits until the condition holds, up to 20 seconds.</summary>
+    Public Shared Function WaitFor(ByVal fCondition As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 80
+            If fCondition() Then Return True
+            Thread.Sleep(250)
+        Next
+        Return fCondition()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p As Process In oStarted
+            If Not p.HasExited Then p.Kill()
+        Next
+        For Each sName As String In Hosts
+            For Each p As Process In Process.GetProcessesByName(sName)
+                p.Kill()
+            Next
+        Next
+    End Sub
+End Class
