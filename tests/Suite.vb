@@ -18,6 +18,9 @@ Public Class Suite
     Public ReadOnly Data As String = Path.Combine(Dir, "data")
     Public ReadOnly Record As String = Path.Combine(Dir, "record.txt")
     Public ReadOnly Ini As String = Path.Combine(App, "FileViewer.ini")
+    ''' <summary>The children's HOME while OwnHome is set: what the folder dialog offers as "Personal".</summary>
+    Public ReadOnly Home As String = Path.Combine(Dir, "home")
+    Public OwnHome As Boolean = False
     Private ReadOnly oStarted As New List(Of Process)
 
     Public Shared ReadOnly Hosts() As String = {"mshta", "vlc", "notepad", "mspaint", "gimp"}
@@ -26,12 +29,13 @@ Public Class Suite
         Dim sBin As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin"))
         Directory.CreateDirectory(App)
         Directory.CreateDirectory(Data)
+        Directory.CreateDirectory(Home)
         For Each f As String In Directory.GetFiles(sBin)
             File.Copy(f, Path.Combine(App, Path.GetFileName(f)))
         Next
         If bWithIni Then
             Directory.CreateDirectory(Temp)
-            File.WriteAllText(Ini, "[options]" & vbCrLf & "StandardFolder=" & vbCrLf & "CurrentPath=" & vbCrLf & "OldPath=" & vbCrLf &
+            File.WriteAllText(Ini, "[options]" & vbCrLf & "StandardFolder=" & vbCrLf & "CurrentPath=" & vbCrLf & "OldPath=" & vbCrLf & "LastSearch=" & vbCrLf &
                 "Title=Start" & vbCrLf & "BackGroundImage=no" & vbCrLf & "TextColor=black" & vbCrLf & "BackGroundColor=white" & vbCrLf &
                 "Temp=" & Temp & vbCrLf & "Gimp=/Programme/GIMP/gimp.exe" & vbCrLf & vbCrLf & "[root]" & vbCrLf &
                 "RootBackGroundImage=no" & vbCrLf & "RootBackGroundColor=red" & vbCrLf & "RootTextColor=black" & vbCrLf & vbCrLf & "[html]" & vbCrLf)
@@ -49,6 +53,7 @@ Public Class Suite
         p.StartInfo.WorkingDirectory = Dir
         p.StartInfo.EnvironmentVariables("MONO_IOMAP") = "all"
         p.StartInfo.EnvironmentVariables("STANDIN_RECORD") = Record
+        If OwnHome Then p.StartInfo.EnvironmentVariables("HOME") = Home
         p.Start()
         oStarted.Add(p)
         Return p
@@ -65,16 +70,27 @@ Public Class Suite
     ''' "{Name}" is pressed as that key instead) and presses Return.
     ''' </summary>
     Public Shared Sub Answer(ByVal sTitle As String, ParamArray aKeys() As String)
-        Dim sArgs As String = "search --sync --onlyvisible --limit 1 --name ""^" & sTitle & "$"" windowfocus --sync %1 sleep 0.5"
+        Dim sScript As String = "w=$(xdotool search --sync --onlyvisible --limit 1 --name '^" & sTitle & "$'); xdotool windowfocus --sync $w; sleep 0.5"
         For Each k As String In aKeys
             If k.StartsWith("{") Then
-                sArgs &= " key " & k.Trim("{"c, "}"c)
+                sScript &= "; xdotool key " & k.Trim("{"c, "}"c)
             Else
-                sArgs &= " type """ & k & """"
+                sScript &= "; xdotool type '" & k & "'"
             End If
         Next
-        Process.Start("xdotool", sArgs & " key Return").Dispose()
+        Process.Start("bash", "-c """ & sScript & "; xdotool key Return""").Dispose()
     End Sub
+
+    ''' <summary>Chooses "Personal" (Home) in the next folder dialog, in the background.</summary>
+    Public Shared Sub ChooseHome()
+        Process.Start("xdotool", "search --sync --onlyvisible --limit 1 --name ""^Browse For Folder$"" windowfocus --sync %1 sleep 0.5 " &
+                      "mousemove --window %1 100 87 click 1 sleep 0.5 mousemove --window %1 175 296 click 1").Dispose()
+    End Sub
+
+    ''' <summary>The page FileViewer wrote last.</summary>
+    Public Function Page() As String
+        Return File.ReadAllText(Path.Combine(Temp, "FileViewer.hta"))
+    End Function
 
     ''' <summary>The stand-ins' record: one line "name arguments" for each start.</summary>
     Public Function Recorded() As String
@@ -83,6 +99,18 @@ Public Class Suite
             Thread.Sleep(250)
         Next
         Return If(File.Exists(Record), File.ReadAllText(Record), "")
+    End Function
+
+    ''' <summary>Whether a window with this title shows.</summary>
+    Public Shared Function Visible(ByVal sTitle As String) As Boolean
+        Dim oInfo As New ProcessStartInfo("xdotool", "search --onlyvisible --name ""^" & sTitle & "$""")
+        oInfo.UseShellExecute = False
+        oInfo.RedirectStandardOutput = True
+        Using p As Process = Process.Start(oInfo)
+            Dim sOut As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return sOut.Trim().Length > 0
+        End Using
     End Function
 
     ''' <summary>Waits until the condition holds, up to 20 seconds.</summary>

@@ -310,11 +310,12 @@ Partial Module main
         If (File.Exists(sTmpFileName) = True) Then
             Dim MyProcess As Process = New Process
             With MyProcess.StartInfo
-                ' Shell execute opens the .hta with its registered Windows handler. Output
-                ' redirection must stay off, because it cannot be combined with shell execute.
+                ' mshta shows the .hta, as for the folder pages. Output redirection must stay off,
+                ' because it cannot be combined with shell execute.
                 .UseShellExecute = True
                 .RedirectStandardOutput = False
-                .FileName = sTmpFileName
+                .FileName = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\mshta.exe"
+                .Arguments = Chr(34) & sTmpFileName & Chr(34)
             End With
             MyProcess.Start()
         End If

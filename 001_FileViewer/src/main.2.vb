@@ -708,7 +708,7 @@ Partial Module main
                                 ' All line breaks are removed, so a file holding one path plus a
                                 ' trailing newline is treated as that path. Only an .mp3 target is
                                 ' played; anything else shows the text file itself.
-                                sText = sText.Replace(vbNewLine, "")
+                                sText = sText.Replace(Environment.NewLine, "")
                                 If File.Exists(sText) Then ' Wenn Text ein Dateiname ist, versuchen abzuspielen
                                     Dim tInfo As New FileInfo(sText)
                                     Select Case tInfo.Extension.ToLower

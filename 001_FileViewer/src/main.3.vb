@@ -268,6 +268,7 @@ Partial Module main
             sb.AppendLine("StandardFolder=")
             sb.AppendLine("CurrentPath=")
             sb.AppendLine("OldPath=")
+            sb.AppendLine("LastSearch=")
             sb.AppendLine("Title=Start")
 
             ' An image named like the program and placed next to it becomes the default

@@ -79,8 +79,8 @@ Partial Module main
                     sContent = System.IO.File.ReadAllText(sFileName, System.Text.Encoding.UTF8)
 
                     ' Ordnerverknüpfungen ergänzen
-                    If System.IO.File.Exists(sContent.Replace(vbCrLf, "")) Then
-                        sContent = sContent.Replace(vbCrLf, "")
+                    If System.IO.File.Exists(sContent.Replace(Environment.NewLine, "")) Then
+                        sContent = sContent.Replace(Environment.NewLine, "")
                         sb.AppendLine("<a href=" & g & "#@" & g & " onClick=" & g & "DoShowFile('" & EscapeScriptString(sContent) & "')" & g & ">Verknüpfung</a>")
                     ElseIf Not System.IO.Directory.Exists(sContent) Then
                         sContent = ""
@@ -112,7 +112,7 @@ Partial Module main
             If sContent.Length > 0 Then
 
                 ' Dateiverknüpfung
-                sContent = sContent.Replace(vbCrLf, "")
+                sContent = sContent.Replace(Environment.NewLine, "")
                 If System.IO.File.Exists(sContent) Then
                     ' do nothing
                 ElseIf System.IO.Directory.Exists(sContent) Then

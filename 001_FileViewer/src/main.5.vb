@@ -57,8 +57,9 @@ Partial Module main
     '--Ausgabe 
     If File.Exists(sMyPath & sMyName & ".ini") = True Then
       sTotal = My.Computer.FileSystem.ReadAllText(sMyPath & sMyName & ".ini")
-      ' The file is split only on CR+LF, so lines ending in a bare LF stay joined.
-      aLines = Split(sTotal, vbCrLf)
+      ' The file is split at the system's line break, the one SetValue writes it with (CR+LF on
+      ' Windows), so lines ending in another break stay joined.
+      aLines = Split(sTotal, Environment.NewLine)
       sDisplayName = ""
       sStyle = ""
       ' Leading spaces are stripped one at a time by jumping between bb and aa. An all-space line

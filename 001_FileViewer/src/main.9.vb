@@ -423,7 +423,8 @@ Partial Module main
             Dim p As New Process()
             p.StartInfo.UseShellExecute = True ' uses the operating system shell
             p.StartInfo.RedirectStandardOutput = False
-            p.StartInfo.FileName = sFilename
+            p.StartInfo.FileName = Environment.GetFolderPath(Environment.SpecialFolder.System) & "\mshta.exe"
+            p.StartInfo.Arguments = Chr(34) & sFilename & Chr(34)
             p.Start()
         End If
     End Sub
