@@ -22,6 +22,7 @@ Public Class Suite
     Public ReadOnly Home As String = Path.Combine(Dir, "home")
     Public OwnHome As Boolean = False
     Private ReadOnly oStarted As New List(Of Process)
+    Private Shared ReadOnly oAnswers As New List(Of Process)
 
     Public Shared ReadOnly Hosts() As String = {"mshta", "vlc", "notepad", "mspaint", "gimp"}
 
@@ -70,7 +71,7 @@ Public Class Suite
     ''' "{Name}" is pressed as that key instead) and presses Return.
     ''' </summary>
     Public Shared Sub Answer(ByVal sTitle As String, ParamArray aKeys() As String)
-        Dim sScript As String = "w=$(xdotool search --sync --onlyvisible --limit 1 --name '^" & sTitle & "$'); xdotool windowfocus --sync $w; sleep 0.5"
+        Dim sScript As String = "w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); xdotool windowfocus --sync $w; sleep 0.5"
         For Each k As String In aKeys
             If k.StartsWith("{") Then
                 sScript &= "; xdotool key " & k.Trim("{"c, "}"c)
@@ -78,18 +79,45 @@ Public Class Suite
                 sScript &= "; xdotool type '" & k & "'"
             End If
         Next
-        Process.Start("bash", "-c """ & sScript & "; xdotool key Return""").Dispose()
+        oAnswers.Add(Process.Start("bash", "-c """ & sScript & "; xdotool key Return"""))
+    End Sub
+
+    ''' <summary>
+    ''' The whole title as xdotool's pattern: it reads a title's non-ASCII letters as several
+    ''' other characters, so each of them matches any run.
+    ''' </summary>
+    Private Shared Function Pattern(ByVal sTitle As String) As String
+        Dim sPattern As String = "^"
+        For Each c As Char In sTitle
+            sPattern &= If(AscW(c) > 127, ".*", c.ToString())
+        Next
+        Return sPattern & "$"
+    End Function
+
+    ''' <summary>Closes the next window with this title with Escape, in the background.</summary>
+    Public Shared Sub Cancel(ByVal sTitle As String)
+        oAnswers.Add(Process.Start("bash", "-c ""w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); xdotool windowfocus --sync $w; sleep 0.5; xdotool key Escape"""))
     End Sub
 
     ''' <summary>Chooses "Personal" (Home) in the next folder dialog, in the background.</summary>
     Public Shared Sub ChooseHome()
-        Process.Start("xdotool", "search --sync --onlyvisible --limit 1 --name ""^Browse For Folder$"" windowfocus --sync %1 sleep 0.5 " &
-                      "mousemove --window %1 100 87 click 1 sleep 0.5 mousemove --window %1 175 296 click 1").Dispose()
+        oAnswers.Add(Process.Start("xdotool", "search --sync --onlyvisible --limit 1 --name ""^Browse For Folder$"" windowfocus --sync %1 sleep 0.5 " &
+                      "mousemove --window %1 100 87 click 1 sleep 0.5 mousemove --window %1 175 296 click 1"))
     End Sub
 
     ''' <summary>The page FileViewer wrote last.</summary>
     Public Function Page() As String
         Return File.ReadAllText(Path.Combine(Temp, "FileViewer.hta"))
+    End Function
+
+    ''' <summary>
+    ''' The .tmp marker of a folder's open page, as a page leaves it ("start"); RefreshFolder
+    ''' writes "refresh" into it.
+    ''' </summary>
+    Public Function Marker(ByVal sFolder As String) As String
+        Dim sMarker As String = Path.Combine(Temp, sFolder.Replace("_", "@uLine@").Replace("/", "_") & ".tmp")
+        If Not File.Exists(sMarker) Then File.WriteAllText(sMarker, "start")
+        Return sMarker
     End Function
 
     ''' <summary>The stand-ins' record: one line "name arguments" for each start.</summary>
@@ -103,7 +131,7 @@ Public Class Suite
 
     ''' <summary>Whether a window with this title shows.</summary>
     Public Shared Function Visible(ByVal sTitle As String) As Boolean
-        Dim oInfo As New ProcessStartInfo("xdotool", "search --onlyvisible --name ""^" & sTitle & "$""")
+        Dim oInfo As New ProcessStartInfo("xdotool", "search --onlyvisible --name """ & Pattern(sTitle) & """")
         oInfo.UseShellExecute = False
         oInfo.RedirectStandardOutput = True
         Using p As Process = Process.Start(oInfo)
@@ -123,9 +151,11 @@ Public Class Suite
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p As Process In oStarted
+        For Each p As Process In oStarted.Concat(oAnswers)
             If Not p.HasExited Then p.Kill()
         Next
+        oAnswers.Clear()
+        Process.Start("pkill", "xdotool").WaitForExit()
         For Each sName As String In Hosts
             For Each p As Process In Process.GetProcessesByName(sName)
                 p.Kill()

@@ -523,8 +523,8 @@ Partial Module main
         Using MyDialog As New OpenFileDialog
             ' Opens the dialog on the current root image when that file still exists.
             If File.Exists(sTargetFile) = True Then
-                MyDialog.InitialDirectory = sTargetFile.Substring(0, sTargetFile.LastIndexOf("\"))
-                MyDialog.FileName = sTargetFile.Substring(sTargetFile.LastIndexOf("\") + 1, sTargetFile.Length - sTargetFile.LastIndexOf("\") - 1)
+                MyDialog.InitialDirectory = sTargetFile.Substring(0, sTargetFile.LastIndexOfAny({"\"c, "/"c}))
+                MyDialog.FileName = sTargetFile.Substring(sTargetFile.LastIndexOfAny({"\"c, "/"c}) + 1, sTargetFile.Length - sTargetFile.LastIndexOfAny({"\"c, "/"c}) - 1)
             End If
 
             MyDialog.Filter = "jpg files (*.jpg)|*.jpg|png files (*.png)|*.png|All files (*.*)|*.*"
@@ -549,7 +549,7 @@ Partial Module main
             ' Preselects the current image file name when it exists.
             If File.Exists(sFolderBackgroundImage) = True Then
                 MyDialog.InitialDirectory = sPath
-                MyDialog.FileName = sFolderBackgroundImage.Substring(sFolderBackgroundImage.LastIndexOf("\") + 1, sFolderBackgroundImage.Length - sFolderBackgroundImage.LastIndexOf("\") - 1)
+                MyDialog.FileName = sFolderBackgroundImage.Substring(sFolderBackgroundImage.LastIndexOfAny({"\"c, "/"c}) + 1, sFolderBackgroundImage.Length - sFolderBackgroundImage.LastIndexOfAny({"\"c, "/"c}) - 1)
             End If
             sFolderBackgroundImage = ""
             MyDialog.Filter = "jpg files (*.jpg)|*.jpg|png files (*.png)|*.png|All files (*.*)|*.*"

@@ -19,7 +19,7 @@ Partial Module main
             sIndexFolderPath = sOptionFileName.Replace(sMyPath, "")
             sIndexFolderPath = sIndexFolderPath.Replace(".ini", "").ToUpper & ":\"
         Else
-            sIndexFolderPath = sOptionFileName.Substring(0, sOptionFileName.LastIndexOf("\"))
+            sIndexFolderPath = sOptionFileName.Substring(0, sOptionFileName.LastIndexOfAny({"\"c, "/"c}))
         End If
         ' Encoded once here. Every later use pastes it unchanged inside single quotes within
         ' double-quoted attributes.

@@ -43,9 +43,9 @@ Partial Module main
         Dim sFN As String = ""
         If Directory.Exists(link) Then
             'keresett link egy mappa:
-            sFN = link.Substring(link.LastIndexOf("\") + 1, link.Length - link.LastIndexOf("\") - 1) & ".txt"
+            sFN = link.Substring(link.LastIndexOfAny({"\"c, "/"c}) + 1, link.Length - link.LastIndexOfAny({"\"c, "/"c}) - 1) & ".txt"
         Else
-            sFN = link.Substring(link.LastIndexOf("\") + 1, link.Length - link.LastIndexOf("\") - 1)
+            sFN = link.Substring(link.LastIndexOfAny({"\"c, "/"c}) + 1, link.Length - link.LastIndexOfAny({"\"c, "/"c}) - 1)
             ' A file's link takes its name with the last extension swapped for .txt, e.g.
             ' report.pdf gives report.txt.
             sFN = sFN.Substring(0, sFN.LastIndexOf(".")) & ".txt"
@@ -55,7 +55,7 @@ Partial Module main
         Dim fbdLink As New FolderBrowserDialog()
         If fbdLink.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' A selected path ending in a backslash, such as a drive root, gets no link file.
-            If Not fbdLink.SelectedPath.EndsWith("\") Then
+            If Not (fbdLink.SelectedPath.EndsWith("\") Or fbdLink.SelectedPath.EndsWith("/")) Then
                 sFN = fbdLink.SelectedPath & "\" & sFN
                 Dim sW As New StreamWriter(sFN, False, Encoding.UTF8)
                 sW.WriteLine(link)

@@ -295,14 +295,14 @@ Partial Module main
                                 If dlgStandard.ShowDialog = DialogResult.OK Then
                                     sStandardOrdner = dlgStandard.SelectedPath & "\"
                                     Dim sLinkFile As String = sParam
-                                    If sLinkFile.Contains("\") Then
+                                    If sLinkFile.IndexOfAny({"\"c, "/"c}) >= 0 Then
                                         ' The link keeps the last path segment with its last
                                         ' extension replaced. For example, "C:\Music\a.b.mp3"
                                         ' becomes "<folder>\a.b.txt" and holds the full original
                                         ' path. A name without a dot gets no ".txt". A parameter
                                         ' without "\" writes no link, but the folder is still
                                         ' saved.
-                                        sLinkFile = sStandardOrdner & sLinkFile.Substring(sLinkFile.LastIndexOf("\") + 1, sLinkFile.Length - sLinkFile.LastIndexOf("\") - 1)
+                                        sLinkFile = sStandardOrdner & sLinkFile.Substring(sLinkFile.LastIndexOfAny({"\"c, "/"c}) + 1, sLinkFile.Length - sLinkFile.LastIndexOfAny({"\"c, "/"c}) - 1)
                                         If sLinkFile.Contains(".") Then sLinkFile = sLinkFile.Substring(0, sLinkFile.LastIndexOf(".")) & ".txt"
                                         Dim writer As New StreamWriter(sLinkFile, False, Encoding.UTF8)
                                         writer.WriteLine(sParam)
@@ -317,8 +317,8 @@ Partial Module main
                             If Directory.Exists(sStandardOrdner) Then
                                 If MsgBox("Soll die Verknüpfung in diesen Ordner erstellt werden?" & vbNewLine & vbNewLine & sStandardOrdner, MsgBoxStyle.OkCancel, "Verknüpfung erstellen") = MsgBoxResult.Ok Then
                                     Dim sLinkFile As String = sParam
-                                    If sLinkFile.Contains("\") Then
-                                        sLinkFile = sStandardOrdner & sLinkFile.Substring(sLinkFile.LastIndexOf("\") + 1, sLinkFile.Length - sLinkFile.LastIndexOf("\") - 1)
+                                    If sLinkFile.IndexOfAny({"\"c, "/"c}) >= 0 Then
+                                        sLinkFile = sStandardOrdner & sLinkFile.Substring(sLinkFile.LastIndexOfAny({"\"c, "/"c}) + 1, sLinkFile.Length - sLinkFile.LastIndexOfAny({"\"c, "/"c}) - 1)
                                         If sLinkFile.Contains(".") Then sLinkFile = sLinkFile.Substring(0, sLinkFile.LastIndexOf(".")) & ".txt"
                                         Dim writer As New StreamWriter(sLinkFile, False, Encoding.UTF8)
                                         writer.WriteLine(sParam)
@@ -338,7 +338,7 @@ Partial Module main
                             ' by cutting at the last "\", so "C:\Music\Old" refreshes "C:\Music".
                             If MsgBox("Ordner löschen" & vbNewLine & vbNewLine & sDir, MsgBoxStyle.YesNo, "Ordner löschen") = MsgBoxResult.Yes Then
                                 Directory.Delete(sDir, True)
-                                sDir = sDir.Substring(0, sDir.LastIndexOf("\"))
+                                sDir = sDir.Substring(0, sDir.LastIndexOfAny({"\"c, "/"c}))
                                 RefreshFolder(sDir)
                             End If
                         End If
@@ -355,8 +355,8 @@ Partial Module main
 
                     Case Is = "DORENAMEFILE"
                         Dim sFile As String = sParam
-                        Dim sPath As String = sFile.Substring(0, sFile.LastIndexOf("\"))
-                        Dim sName As String = sFile.Substring(sFile.LastIndexOf("\") + 1, sFile.Length - sFile.LastIndexOf("\") - 1)
+                        Dim sPath As String = sFile.Substring(0, sFile.LastIndexOfAny({"\"c, "/"c}))
+                        Dim sName As String = sFile.Substring(sFile.LastIndexOfAny({"\"c, "/"c}) + 1, sFile.Length - sFile.LastIndexOfAny({"\"c, "/"c}) - 1)
                         Dim sExt As String = ""
                         If sName.Contains(".") Then
                             ' The extension keeps its dot and only the base name is offered for
@@ -369,7 +369,7 @@ Partial Module main
                         ' InputBox returns "" on cancel, so the original file is shown again. An
                         ' unchanged name does nothing.
                         If sNewName.Length > 0 Then
-                            If sPath & "\" & sNewName & sExt <> sFile Then
+                            If sNewName <> sName Then
                                 Try
                                     ' RenameFile takes only the new name, not a path, so the file
                                     ' stays in its folder.
@@ -388,12 +388,12 @@ Partial Module main
 
                     Case Is = "DOMOVEFILE"
                         Dim sFile As String = sParam
-                        Dim sName As String = sFile.Substring(sFile.LastIndexOf("\"), sFile.Length - sFile.LastIndexOf("\"))
+                        Dim sName As String = sFile.Substring(sFile.LastIndexOfAny({"\"c, "/"c}), sFile.Length - sFile.LastIndexOfAny({"\"c, "/"c}))
                         Using dlg As New SaveFileDialog
                             dlg.Title = "Datei Verschieben"
                             dlg.FileName = sFile
                             If dlg.ShowDialog = DialogResult.OK Then
-                                Dim sPath As String = sFile.Substring(0, sFile.LastIndexOf("\"))
+                                Dim sPath As String = sFile.Substring(0, sFile.LastIndexOfAny({"\"c, "/"c}))
                                 Try
                                     File.Move(sFile, dlg.FileName)
                                     RefreshFolder(sPath)
@@ -418,7 +418,7 @@ Partial Module main
 
                     Case Is = "DOCOPYFILE"
                         Dim sFile As String = sParam
-                        Dim sName As String = sFile.Substring(sFile.LastIndexOf("\"), sFile.Length - sFile.LastIndexOf("\"))
+                        Dim sName As String = sFile.Substring(sFile.LastIndexOfAny({"\"c, "/"c}), sFile.Length - sFile.LastIndexOfAny({"\"c, "/"c}))
                         Using dlg As New SaveFileDialog
                             dlg.Title = "Datei Kopieren"
                             dlg.FileName = sFile
@@ -440,7 +440,7 @@ Partial Module main
                             If File.Exists(sFile) Then
                                 If MsgBox("Datei löschen" & vbNewLine & vbNewLine & sFile, MsgBoxStyle.YesNo, "Datei löschen") = MsgBoxResult.Yes Then
                                     File.Delete(sFile)
-                                    Dim sPath As String = sFile.Substring(0, sFile.LastIndexOf("\"))
+                                    Dim sPath As String = sFile.Substring(0, sFile.LastIndexOfAny({"\"c, "/"c}))
                                     RefreshFolder(sPath)
                                 End If
                             End If
@@ -457,7 +457,7 @@ Partial Module main
                                 Next
                                 System.Threading.Thread.Sleep(1000)
                                 File.Delete(sFile)
-                                Dim sPath As String = sFile.Substring(0, sFile.LastIndexOf("\"))
+                                Dim sPath As String = sFile.Substring(0, sFile.LastIndexOfAny({"\"c, "/"c}))
                                 RefreshFolder(sPath)
                             Catch ex2 As Exception
                                 MsgBox(ex1.Message)
@@ -563,7 +563,7 @@ Partial Module main
                         Dim sOptions As String = sBasePath & "\options.ini"
                         Dim sName As String = sBasePath
                         ' The title is the last path segment, so "C:\Music\Rock" gives "Rock".
-                        If sName.IndexOf("\") >= 0 Then sName = sName.Substring(sName.LastIndexOf("\") + 1, sName.Length - sName.LastIndexOf("\") - 1)
+                        If sName.IndexOfAny({"\"c, "/"c}) >= 0 Then sName = sName.Substring(sName.LastIndexOfAny({"\"c, "/"c}) + 1, sName.Length - sName.LastIndexOfAny({"\"c, "/"c}) - 1)
                         If MsgBox("Dieser Ordner enthält keine Optionen." & vbNewLine & "Sollen die Optionen jetzt erstellt werden?" & vbNewLine & vbNewLine & sOptions, MsgBoxStyle.YesNo, "Optionen für diesen Ordner") = MsgBoxResult.Yes Then
                             WriteFolderOptions(sOptions, sName, "no", "White", "Black", "yes", "no", "no", "no", "no", "no", "yes", "yes")
                             RefreshFolder(sBasePath)
@@ -578,11 +578,11 @@ Partial Module main
                                 ' only folders can be attached. The folder is attached as
                                 ' "<current>\<name>.txt", which holds the full selected path in
                                 ' UTF-8.
-                                If dlgAddFolder.SelectedPath.EndsWith("\") Then
+                                If dlgAddFolder.SelectedPath.EndsWith("\") Or dlgAddFolder.SelectedPath.EndsWith("/") Then
                                     MsgBox("Der ausgewählte Pfad ist ein Laufwerk." & vbNewLine & vbNewLine & "Es können nur Ordner angehängt werden.", MsgBoxStyle.Exclamation, "Kein Ordner")
                                 Else
                                     Dim sFolder As String = dlgAddFolder.SelectedPath
-                                    sFolder = sFolder.Substring(sFolder.LastIndexOf("\") + 1, sFolder.Length - sFolder.LastIndexOf("\") - 1)
+                                    sFolder = sFolder.Substring(sFolder.LastIndexOfAny({"\"c, "/"c}) + 1, sFolder.Length - sFolder.LastIndexOfAny({"\"c, "/"c}) - 1)
                                     Try
                                         File.WriteAllText(sCurrentFolder & "\" & sFolder & ".txt", dlgAddFolder.SelectedPath, Encoding.UTF8)
                                     Catch ex As Exception
@@ -597,7 +597,7 @@ Partial Module main
                         Dim sOptionsFolder As String = sParam
                         Dim sOptionsFile As String = sOptionsFolder & "\options.ini"
                         Dim sOptionsTitle As String = sOptionsFolder
-                        If sOptionsTitle.IndexOf("\") >= 0 Then sOptionsTitle = sOptionsTitle.Substring(sOptionsTitle.LastIndexOf("\") + 1, sOptionsTitle.Length - sOptionsTitle.LastIndexOf("\") - 1)
+                        If sOptionsTitle.IndexOfAny({"\"c, "/"c}) >= 0 Then sOptionsTitle = sOptionsTitle.Substring(sOptionsTitle.LastIndexOfAny({"\"c, "/"c}) + 1, sOptionsTitle.Length - sOptionsTitle.LastIndexOfAny({"\"c, "/"c}) - 1)
                         If File.Exists(sOptionsFile) Then
                             GoOptions(sOptionsFile, "FOLDER")
                         Else
@@ -625,7 +625,7 @@ Partial Module main
                                 ' the parameter followed by "\b.mp3". An existing target makes
                                 ' File.Move throw into the outer handler.
                                 If sa.Length = 1 Then
-                                    Dim sDest As String = sParam & sSource.Substring(sSource.LastIndexOf("\"), sSource.Length - sSource.LastIndexOf("\"))
+                                    Dim sDest As String = sParam & sSource.Substring(sSource.LastIndexOfAny({"\"c, "/"c}), sSource.Length - sSource.LastIndexOfAny({"\"c, "/"c}))
                                     File.Move(sSource, sDest)
                                     RefreshFolder(sNewFolder)
                                 End If
@@ -852,7 +852,7 @@ Partial Module main
                     Case Is = "DOOPTIONS"
                         Dim sOptionsFile As String = GetValue("CurrentPath") & "\options.ini"
                         Dim sOptionsTitle As String = GetValue("CurrentPath")
-                        If sOptionsTitle.IndexOf("\") >= 0 Then sOptionsTitle = sOptionsTitle.Substring(sOptionsTitle.LastIndexOf("\") + 1, sOptionsTitle.Length - sOptionsTitle.LastIndexOf("\") - 1)
+                        If sOptionsTitle.IndexOfAny({"\"c, "/"c}) >= 0 Then sOptionsTitle = sOptionsTitle.Substring(sOptionsTitle.LastIndexOfAny({"\"c, "/"c}) + 1, sOptionsTitle.Length - sOptionsTitle.LastIndexOfAny({"\"c, "/"c}) - 1)
                         If File.Exists(sOptionsFile) Then
                             GoOptions(sOptionsFile, "FOLDER")
                         Else
@@ -888,7 +888,7 @@ Partial Module main
                             ' "Display=<last segment>" and the full path. For example, "D:\Music"
                             ' gives "Display=Music". A drive root such as "D:\" gives an empty
                             ' display name.
-                            sIniText = sIniText & vbNewLine & "Display=" & sNewPath.Substring(sNewPath.LastIndexOf("\") + 1, sNewPath.Length - sNewPath.LastIndexOf("\") - 1) & vbNewLine & sNewPath
+                            sIniText = sIniText & vbNewLine & "Display=" & sNewPath.Substring(sNewPath.LastIndexOfAny({"\"c, "/"c}) + 1, sNewPath.Length - sNewPath.LastIndexOfAny({"\"c, "/"c}) - 1) & vbNewLine & sNewPath
                             File.WriteAllText(sIniFile, sIniText)
                         End If
 

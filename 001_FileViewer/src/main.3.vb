@@ -435,8 +435,8 @@ Partial Module main
         sLine = ""
         ' Takes the text after the last backslash: "C:\Music\options.ini" gives Substring(9, 11) =
         ' "options.ini". A name with no backslash is kept whole.
-        sFolder = sFileName.Substring(sFileName.LastIndexOf("\") + 1, _
-                                      sFileName.Length - sFileName.LastIndexOf("\") - 1)
+        sFolder = sFileName.Substring(sFileName.LastIndexOfAny({"\"c, "/"c}) + 1, _
+                                      sFileName.Length - sFileName.LastIndexOfAny({"\"c, "/"c}) - 1)
 
         bAdd = True
         If File.Exists(sFileName) Then

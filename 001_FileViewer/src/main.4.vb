@@ -33,7 +33,7 @@ Partial Module main
 
         sw.BaseStream.Seek(0, SeekOrigin.End)
 
-        If sFileName.LastIndexOf(".") > sFileName.LastIndexOf("\") Then
+        If sFileName.LastIndexOf(".") > sFileName.LastIndexOfAny({"\"c, "/"c}) Then
             sExt = sFileName.Substring(sFileName.LastIndexOf("."), sFileName.Length - sFileName.LastIndexOf("."))
         Else
             sExt = ""
@@ -48,7 +48,7 @@ Partial Module main
 
         sb.AppendLine("<body onLoad=" & g & "AppStart()" & g & ">")
         sb.AppendLine("<a name=" & g & "#_top" & g & "></a>")
-        sb.AppendLine("<h1><a href=" & g & "#" & g & " onClick=" & g & "DoShowFileClose('" & EscapeScriptString(sFileName) & "')" & g & " title=" & g & "Aktualisieren" & g & ">" & System.Net.WebUtility.HtmlEncode(sFileName.Substring(sFileName.LastIndexOf("\") + 1, sFileName.Length - sFileName.LastIndexOf("\") - 1)) & "</a></h1>")
+        sb.AppendLine("<h1><a href=" & g & "#" & g & " onClick=" & g & "DoShowFileClose('" & EscapeScriptString(sFileName) & "')" & g & " title=" & g & "Aktualisieren" & g & ">" & System.Net.WebUtility.HtmlEncode(sFileName.Substring(sFileName.LastIndexOfAny({"\"c, "/"c}) + 1, sFileName.Length - sFileName.LastIndexOfAny({"\"c, "/"c}) - 1)) & "</a></h1>")
 
 
         sContent = ""
