@@ -42,8 +42,8 @@ Public Class StartTests
 
     <Fact>
     Public Sub MultiRenameListsTheFolderAndRenamesByTheRules()
-        Using s As New Suite
-            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\caltaLix\MultiRename").SetValue("options", "Track|Song")
+        Using s As New Suite With {.OwnHome = True}
+            s.SetRegistryValue("Software\caltaLix\MultiRename", "options", "Track|Song")
             File.WriteAllText(Path.Combine(s.Data, "Track 1.mp3"), "x")
             s.Start("MultiRename.exe", s.Data)
             Suite.Answer("MultiRename")

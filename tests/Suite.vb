@@ -120,6 +120,27 @@ Public Class Suite
         Return sMarker
     End Function
 
+    ''' <summary>
+    ''' A value of the children's HKEY_CURRENT_USER (OwnHome), read from the file where Mono
+    ''' keeps it, since a running Mono reads that file only once.
+    ''' </summary>
+    Public Function RegistryValue(ByVal sKey As String, ByVal sName As String) As String
+        Dim sFile As String = RegistryFile(sKey)
+        If Not File.Exists(sFile) Then Return Nothing
+        Dim oValue = XDocument.Load(sFile).Root.Elements("value").FirstOrDefault(Function(x) x.Attribute("name").Value = sName)
+        Return If(oValue Is Nothing, Nothing, oValue.Value)
+    End Function
+
+    Public Sub SetRegistryValue(ByVal sKey As String, ByVal sName As String, ByVal sValue As String)
+        Dim sFile As String = RegistryFile(sKey)
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        Call New XDocument(New XElement("values", New XElement("value", New XAttribute("name", sName), New XAttribute("type", "string"), sValue))).Save(sFile)
+    End Sub
+
+    Private Function RegistryFile(ByVal sKey As String) As String
+        Return Path.Combine(Home, ".mono", "registry", "CurrentUser", sKey.ToLower().Replace("\", "/"), "values.xml")
+    End Function
+
     ''' <summary>The stand-ins' record: one line "name arguments" for each start.</summary>
     Public Function Recorded() As String
         For i As Integer = 1 To 20
