@@ -37,7 +37,7 @@ Public Class FileViewerActionTests
 
     <Fact>
     Public Sub MoveAndCopyTakeTheTargetFromTheSaveDialog()
-        Using s As New Suite
+        Using s As New Suite With {.OwnHome = True}
             Dim sFile As String = Path.Combine(s.Data, "lied.mp3")
             File.WriteAllText(sFile, "x")
             Dim sMarker As String = s.Marker(s.Data)

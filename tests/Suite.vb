@@ -45,11 +45,14 @@ Public Class Suite
         File.WriteAllText(sConfig, File.ReadAllText(sConfig).Replace("D:\Temp\current.txt", Path.Combine(Temp, "current.txt")))
     End Sub
 
-    ''' <summary>Starts App/exe with its arguments and returns at once.</summary>
+    ''' <summary>
+    ''' Starts App/exe with its arguments and returns at once. Mono parses the arguments as a
+    ''' shell does, so each backslash is doubled to reach the program as it is.
+    ''' </summary>
     Public Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
         Dim p As New Process
         p.StartInfo.FileName = "mono"
-        p.StartInfo.Arguments = """" & Path.Combine(App, sExe) & """ " & sArgs
+        p.StartInfo.Arguments = """" & Path.Combine(App, sExe) & """ " & sArgs.Replace("\", "\\")
         p.StartInfo.UseShellExecute = False
         p.StartInfo.WorkingDirectory = Dir
         p.StartInfo.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -71,15 +74,18 @@ Public Class Suite
     ''' "{Name}" is pressed as that key instead) and presses Return.
     ''' </summary>
     Public Shared Sub Answer(ByVal sTitle As String, ParamArray aKeys() As String)
-        Dim sScript As String = "w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); xdotool windowfocus --sync $w; sleep 0.5"
+        Dim sKeys As String = ""
         For Each k As String In aKeys
             If k.StartsWith("{") Then
-                sScript &= "; xdotool key " & k.Trim("{"c, "}"c)
+                sKeys &= "xdotool key " & k.Trim("{"c, "}"c) & "; "
             Else
-                sScript &= "; xdotool type '" & k & "'"
+                sKeys &= "xdotool key ctrl+a; xdotool type '" & k & "'; "
             End If
         Next
-        oAnswers.Add(Process.Start("bash", "-c """ & sScript & "; xdotool key Return"""))
+        ' Tried again while the window stays, in case the keys came before it took them.
+        oAnswers.Add(Process.Start("bash", "-c ""w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); " &
+            "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w; sleep 0.5; " & sKeys & "xdotool key Return; sleep 3; " &
+            "xdotool getwindowname $w >/dev/null 2>&1 || break; done"""))
     End Sub
 
     ''' <summary>
