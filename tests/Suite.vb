@@ -27,7 +27,7 @@ Public Class Suite
     Public Shared ReadOnly Hosts() As String = {"mshta", "vlc", "notepad", "mspaint", "gimp"}
 
     Public Sub New(Optional ByVal bWithIni As Boolean = True)
-        Dim sBin As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin"))
+        Dim sBin As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Suite).Assembly.Location), "..", "..", "bin"))
         Directory.CreateDirectory(App)
         Directory.CreateDirectory(Data)
         Directory.CreateDirectory(Home)
@@ -85,7 +85,7 @@ Public Class Suite
         ' Tried again while the window stays, in case the keys came before it took them.
         oAnswers.Add(Process.Start("bash", "-c ""w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); " &
             "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w; sleep 0.5; " & sKeys & "xdotool key Return; sleep 3; " &
-            "xdotool getwindowname $w >/dev/null 2>&1 || break; done"""))
+            "xdotool search --onlyvisible --name '" & Pattern(sTitle) & "' | grep -qx $w || break; done"""))
     End Sub
 
     ''' <summary>
@@ -183,6 +183,8 @@ Public Class Suite
         Next
         oAnswers.Clear()
         Process.Start("pkill", "xdotool").WaitForExit()
+        ' Lets the tray drop the icons of the programs ended here.
+        Thread.Sleep(500)
         For Each sName As String In Hosts
             For Each p As Process In Process.GetProcessesByName(sName)
                 p.Kill()

@@ -146,7 +146,7 @@ Partial Module main
                     bFolderIndexDir = False
                     bFolderPlay = False
                     bFolderHideDirUp = False
-                    Dim drive As New DriveInfo(sPath)
+                    Dim drive As New DriveInfo(dirInfo.FullName)
                     sFolderTitle = drive.VolumeLabel
                     ' With an empty volume label, the title falls back to the full path.
                     If sFolderTitle.Length = 0 Then

@@ -216,6 +216,8 @@ Public Class frmPlayList
         ' Closing frmStartUp exits the whole application.
         If bEnde Then
             IO.File.WriteAllText(sTempFile & "tmp", "mark0")
+            ' The tray icon goes first: Mono hangs or fails at the end while it still shows.
+            NotifyIcon.Dispose()
             frmStartUp.Close()
         Else
             e.Cancel = True
@@ -400,7 +402,8 @@ Public Class frmPlayList
             Proc.StartInfo.UseShellExecute = True
             Proc.StartInfo.RedirectStandardOutput = False
             Proc.StartInfo.FileName = "D:\@\@\@.exe"
-            Proc.StartInfo.Arguments = "GoDir " & sCurrentPath & ";;;cData"
+            ' The quotes keep the folder's backslashes, which Mono's argument parsing would drop.
+            Proc.StartInfo.Arguments = "GoDir """ & sCurrentPath & """;;;cData"
             Proc.Start()
             ' The markers are written again after the launch, in the same order and spacing as in
             ' PlaySelected.
