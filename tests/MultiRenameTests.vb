@@ -5,6 +5,7 @@ Imports MultiRename
 
 ''' <summary>MultiRename's form as the program builds it (its default instances), in this process.</summary>
 Public Class MultiRenameTests
+    Implements IDisposable
     Private Const sKey As String = "HKEY_CURRENT_USER\Software\caltaLix\MultiRename"
 
     Private Shared ReadOnly Property Main As frmMain
@@ -92,6 +93,11 @@ Public Class MultiRenameTests
             Raise(Main.btnStart, "OnClick")
             Assert.Equal(2, Directory.GetFiles(s.Data).Length)
         End Using
+    End Sub
+
+    ''' <summary>Takes the form and its tray icon away while the display still answers.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Main.Dispose()
     End Sub
 
     ''' <summary>Raises a control's event (OnClick, OnDoubleClick) as the mouse does.</summary>

@@ -121,7 +121,7 @@ Public Class Suite
     ''' writes "refresh" into it.
     ''' </summary>
     Public Function Marker(ByVal sFolder As String) As String
-        Dim sMarker As String = Path.Combine(Temp, sFolder.Replace("_", "@uLine@").Replace("/", "_") & ".tmp")
+        Dim sMarker As String = Path.Combine(Temp, sFolder.Replace("_", "@uLine@").Replace("\", "_").Replace("/", "_") & ".tmp")
         If Not File.Exists(sMarker) Then File.WriteAllText(sMarker, "start")
         Return sMarker
     End Function

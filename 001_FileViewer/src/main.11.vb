@@ -400,7 +400,7 @@ Partial Module main
 
                 ' The program's own folder is the start page. Its settings go through SetValue,
                 ' not a folder file.
-                If sPath & "\" = sMyPath Then
+                If sPath & Path.DirectorySeparatorChar = sMyPath Then
                     SetValue("TextColor", sFolderTextColor)
                     RefreshFolder("Start")
                 Else
@@ -429,7 +429,7 @@ Partial Module main
         sFolderNewTitle = sFolderNewTitle.Replace(">", "&gt;")
         sFolderNewTitle = sFolderNewTitle.Replace("<", "&lt;")
 
-        If sPath & "\" = sMyPath Then
+        If sPath & Path.DirectorySeparatorChar = sMyPath Then
             SetValue("Title", sFolderNewTitle)
             RefreshFolder("Start")
         Else
@@ -488,7 +488,7 @@ Partial Module main
                 Dim FolderProtected As String = booleanToString(bFolderProtected)
                 Dim CloseWindow As String = booleanToString(bCloseWindow)
 
-                If sPath & "\" = sMyPath Then
+                If sPath & Path.DirectorySeparatorChar = sMyPath Then
                     SetValue("BackgroundColor", sFolderBackGroundColor)
                 Else
                     If sPath.EndsWith("\") = True Then
@@ -567,7 +567,7 @@ Partial Module main
                 ' Picking an image resets the folder to white text on black.
                 sFolderTextColor = "White"
                 sFolderBackGroundColor = "Black"
-                If sPath & "\" = sMyPath Then
+                If sPath & Path.DirectorySeparatorChar = sMyPath Then
                     SetValue("BackgroundImage", MyDialog.FileName)
                 Else
                     If sPath.EndsWith("\") = True Then
