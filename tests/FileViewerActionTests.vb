@@ -153,6 +153,23 @@ Public Class FileViewerActionTests
     End Sub
 
     <Fact>
+    Public Sub AddLinkStandardWithoutIniAsksForTheFolderAndStoresIt()
+        Using s As New Suite(False) With {.OwnHome = True}
+            Dim sFile As String = Path.Combine(s.Data, "lied.mp3")
+            File.WriteAllText(sFile, "x")
+            Dim p As Process = s.Start("FileViewer.exe", "ADDLINKSTANDARD " & sFile)
+            Suite.Answer("Datei Browser")
+            Suite.ChooseHome()
+            Suite.Answer("Programmpfad zu Gimp angeben", "/Programme/GIMP/gimp.exe")
+            Assert.True(Suite.WaitFor(Function() File.Exists(s.Ini)))
+            Suite.ChooseHome()
+            Assert.True(p.WaitForExit(30000))
+            Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, "lied.txt")).Trim())
+            Assert.Contains("StandardFolder=" & s.Home & "\", File.ReadAllLines(s.Ini))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MoveHereAndMultiMoveMoveTheFiles()
         Using s As New Suite
             s.OwnHome = True

@@ -97,7 +97,7 @@ Public Class FileViewerOptionsTests
     End Sub
 
     <Fact>
-    Public Sub ColoursAndPicturesAreWrittenAndKeepTextReadable()
+    Public Sub FolderColoursAndPictureAreWrittenAndKeepTextReadable()
         Using s As New Suite With {.OwnHome = True}
             File.WriteAllText(Path.Combine(s.Data, "options.ini"), "Title=Ordner" & vbCrLf & "TextColor=black" & vbCrLf & "BackGroundColor=white" & vbCrLf & "[html]" & vbCrLf)
             Dim sPicture As String = Path.Combine(s.Home, "bild.jpg")
@@ -114,7 +114,12 @@ Public Class FileViewerOptionsTests
             For Each sLine As String In {"BackGroundImage=" & sPicture, "TextColor=White", "BackGroundColor=Black"}
                 Assert.Contains(sLine, Options(s.Data))
             Next
+        End Using
+    End Sub
 
+    <Fact>
+    Public Sub RootAndStartColoursAndPicturesAreWrittenAndKeepTextReadable()
+        Using s As New Suite With {.OwnHome = True}
             RunAnswered(s, "DOROOTCOLOR", "Color")
             RunAnswered(s, "DOCOLOR", "Color")
             Dim aIni() As String = File.ReadAllLines(s.Ini)

@@ -79,6 +79,10 @@ Public Class FileViewerPageTests
             File.Delete(Path.Combine(s.Temp, "FileViewer.hta"))
             s.Run("FileViewer.exe", "GOBACK")
             Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & sFolder & "')""", s.Page())
+            s.Run("FileViewer.exe", "GODIR " & Path.Combine(s.Data, "fehlt"))
+            Assert.Contains("onClick=""GoDirClose('/')""", s.Page())
+            s.Run("FileViewer.exe", "GOLAST")
+            Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & sFolder & "')""", s.Page())
         End Using
     End Sub
 

@@ -83,7 +83,10 @@ Public Class Suite
             End If
         Next
         ' Tried again while the window stays, in case the keys came before it took them.
-        oAnswers.Add(Process.Start("bash", "-c ""w=$(xdotool search --sync --onlyvisible --limit 1 --name '" & Pattern(sTitle) & "'); " &
+        ' A dialog's buttons are windows too, and "Open" names one: the largest window is the dialog.
+        oAnswers.Add(Process.Start("bash", "-c ""xdotool search --sync --onlyvisible --name '" & Pattern(sTitle) & "' >/dev/null; sleep 0.5; " &
+            "w=$(for i in $(xdotool search --onlyvisible --name '" & Pattern(sTitle) & "'); do eval $(xdotool getwindowgeometry --shell $i); " &
+            "echo $((WIDTH * HEIGHT)) $i; done | sort -n | tail -1 | cut -d' ' -f2); " &
             "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w; sleep 0.5; " & sKeys & "xdotool key Return; sleep 3; " &
             "xdotool search --onlyvisible --name '" & Pattern(sTitle) & "' | grep -qx $w || break; done"""))
     End Sub
