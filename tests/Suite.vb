@@ -70,8 +70,8 @@ Public Class Suite
     End Sub
 
     ''' <summary>
-    ''' Answers the next window with this title, in the background: types each text given (a
-    ''' "{Name}" is pressed as that key instead) and presses Return.
+    ''' Answers the next window with this title, in the background: types each text given over
+    ''' the text there (a "{Name}" is pressed as that key instead) and presses Return.
     ''' </summary>
     Public Shared Sub Answer(ByVal sTitle As String, ParamArray aKeys() As String)
         Dim sKeys As String = ""
