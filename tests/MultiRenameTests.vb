@@ -95,8 +95,12 @@ Public Class MultiRenameTests
         End Using
     End Sub
 
-    ''' <summary>Takes the form and its tray icon away while the display still answers.</summary>
+    ''' <summary>
+    ''' Takes the form and its tray icon away while the display still answers. Mono's NotifyIcon
+    ''' does not join the form's components, so the form's Dispose leaves it showing.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        Main.NotifyIcon.Dispose()
         Main.Dispose()
     End Sub
 
