@@ -84,11 +84,16 @@ Public Class Suite
         Next
         ' Tried again while the window stays, in case the keys came before it took them.
         ' A dialog's buttons are windows too, and "Open" names one: the largest window is the dialog.
-        oAnswers.Add(Process.Start("bash", "-c ""xdotool search --sync --onlyvisible --name '" & Pattern(sTitle) & "' >/dev/null; sleep 0.5; " &
-            "w=$(for i in $(xdotool search --onlyvisible --name '" & Pattern(sTitle) & "'); do eval $(xdotool getwindowgeometry --shell $i); " &
+        ' Keys go only to that window while it has the focus (a message box dies of typed letters),
+        ' and the answer ends as soon as it is gone, before the next program can show a window
+        ' under the same id.
+        Dim sWindows As String = "--onlyvisible --name '" & Pattern(sTitle) & "'"
+        oAnswers.Add(Process.Start("bash", "-c ""xdotool search --sync " & sWindows & " >/dev/null; sleep 0.5; " &
+            "w=$(for i in $(xdotool search " & sWindows & "); do eval $(xdotool getwindowgeometry --shell $i); " &
             "echo $((WIDTH * HEIGHT)) $i; done | sort -n | tail -1 | cut -d' ' -f2); " &
-            "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w; sleep 0.5; " & sKeys & "xdotool key Return; sleep 3; " &
-            "xdotool search --onlyvisible --name '" & Pattern(sTitle) & "' | grep -qx $w || break; done"""))
+            "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w || exit; sleep 0.5; " &
+            "if [ x$(xdotool getwindowfocus) = x$w ]; then " & sKeys & "xdotool key Return; fi; " &
+            "for t in $(seq 15); do sleep 0.2; xdotool search " & sWindows & " | grep -qx $w || exit; done; done"""))
     End Sub
 
     ''' <summary>
