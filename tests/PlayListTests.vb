@@ -33,13 +33,44 @@ Public Class PlayListTests
             File.WriteAllText(Path.Combine(s.Temp, "current.txt"), "3," & sBase)
             Assert.True(Suite.WaitFor(Function() s.Recorded().Contains("vlc --one-instance " & Path.Combine(s.Data, "c.mp3"))))
             Assert.True(Suite.WaitFor(Function() Marker(s, s.Data) = "scroll380"))
+            Assert.False(p.HasExited)
+        End Using
+    End Sub
 
+    ''' <summary>Shows a folder's page in FileViewer and clicks its one song there, as the page's link does.</summary>
+    Private Shared Sub ClickSong(ByVal s As Suite, ByVal sFolder As String, ByVal sSong As String)
+        File.WriteAllText(Path.Combine(sFolder, sSong), "x")
+        s.Run("FileViewer.exe", "GODIR " & sFolder)
+        s.Run("FileViewer.exe", "RUNFILE 1," & Path.Combine(sFolder, sSong) & ";;;Temp=" & s.Temp & "\" & sFolder.Replace("/", "_") & ".tmp")
+    End Sub
+
+    ''' <summary>How many PlayList processes run from this suite's folder.</summary>
+    Private Shared Function PlayLists(ByVal s As Suite) As Integer
+        Dim oInfo As New ProcessStartInfo("pgrep", "-c -f " & Path.Combine(s.App, "PlayList.exe"))
+        oInfo.UseShellExecute = False
+        oInfo.RedirectStandardOutput = True
+        Using p As Process = Process.Start(oInfo)
+            Dim sCount As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return CInt(sCount)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub OnePlayListFollowsTheSongsClickedInTwoFolders()
+        Using s As New Suite
             Dim sOther As String = Path.Combine(s.Data, "Andere")
             Directory.CreateDirectory(sOther)
-            File.WriteAllText(Path.Combine(s.Temp, "current.txt"), "1," & WriteList(s, sOther, "x.mp3"))
-            Assert.True(Suite.WaitFor(Function() s.Recorded().Contains("vlc --one-instance " & Path.Combine(sOther, "x.mp3"))))
-            Assert.True(Suite.WaitFor(Function() Marker(s, sOther) = "scroll300"))
-            Assert.False(p.HasExited)
+            ClickSong(s, s.Data, "Rain.mp3")
+            Assert.True(Suite.WaitFor(Function() s.Recorded().Contains("vlc --one-instance " & Path.Combine(s.Data, "Rain.mp3"))))
+            ' The next song is clicked once the first one plays and its page has scrolled to it.
+            Assert.True(Suite.WaitFor(Function() Marker(s, s.Data).StartsWith("scroll")))
+            Threading.Thread.Sleep(1000)
+            ClickSong(s, sOther, "River.mp3")
+            Assert.True(Suite.WaitFor(Function() s.Recorded().Contains("vlc --one-instance " & Path.Combine(sOther, "River.mp3"))))
+            Assert.True(Suite.WaitFor(Function() PlayLists(s) = 1))
+            Dim sScroll As String = File.ReadAllLines(Path.Combine(s.Temp, sOther.Replace("/", "_") & ".txt"))(0).Split(","c)(1)
+            Assert.True(Suite.WaitFor(Function() Marker(s, sOther) = "scroll" & sScroll))
         End Using
     End Sub
 

@@ -191,6 +191,8 @@ Public Class Suite
         Next
         oAnswers.Clear()
         Process.Start("pkill", "xdotool").WaitForExit()
+        ' A PlayList that FileViewer started would take over the next test's PlayList start.
+        Process.Start("pkill", "-f " & Path.Combine(App, "PlayList.exe")).WaitForExit()
         ' Lets the tray drop the icons of the programs ended here.
         Thread.Sleep(500)
         For Each sName As String In Hosts
