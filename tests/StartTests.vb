@@ -41,13 +41,16 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub MultiRenameListsTheFolderAndRenamesByTheRules()
+    Public Sub MultiRenameRenamesTheFolderByTheRulesAndEndsCleanly()
         Using s As New Suite With {.OwnHome = True}
             s.SetRegistryValue("Software\caltaLix\MultiRename", "options", "Track|Song")
             File.WriteAllText(Path.Combine(s.Data, "Track 1.mp3"), "x")
-            s.Start("MultiRename.exe", s.Data)
-            Suite.Answer("MultiRename")
-            Assert.True(Suite.WaitFor(Function() File.Exists(Path.Combine(s.Data, "Song 1.mp3"))))
+            Dim p As Process = s.Start("MultiRename.exe", s.Data, bErrors:=True)
+            Suite.Confirm("MultiRename")
+            Assert.True(p.WaitForExit(30000), "MultiRename did not end")
+            Assert.True(File.Exists(Path.Combine(s.Data, "Song 1.mp3")))
+            Assert.Equal(0, p.ExitCode)
+            Assert.DoesNotContain("Unhandled", p.StandardError.ReadToEnd())
         End Using
     End Sub
 

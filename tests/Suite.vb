@@ -49,11 +49,12 @@ Public Class Suite
     ''' Starts App/exe with its arguments and returns at once. Mono parses the arguments as a
     ''' shell does, so each backslash is doubled to reach the program as it is.
     ''' </summary>
-    Public Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
+    Public Function Start(ByVal sExe As String, ByVal sArgs As String, Optional ByVal bErrors As Boolean = False) As Process
         Dim p As New Process
         p.StartInfo.FileName = "mono"
         p.StartInfo.Arguments = """" & Path.Combine(App, sExe) & """ " & sArgs.Replace("\", "\\")
         p.StartInfo.UseShellExecute = False
+        p.StartInfo.RedirectStandardError = bErrors
         p.StartInfo.WorkingDirectory = Dir
         p.StartInfo.EnvironmentVariables("MONO_IOMAP") = "all"
         p.StartInfo.EnvironmentVariables("STANDIN_RECORD") = Record
@@ -94,6 +95,17 @@ Public Class Suite
             "for i in 1 2 3; do timeout 5 xdotool windowfocus --sync $w || exit; sleep 0.5; " &
             "if [ x$(xdotool getwindowfocus) = x$w ]; then " & sKeys & "xdotool key Return; fi; " &
             "for t in $(seq 15); do sleep 0.2; xdotool search " & sWindows & " | grep -qx $w || exit; done; done"""))
+    End Sub
+
+    ''' <summary>
+    ''' Presses Return in the window with this title, in the background, until a message with the
+    ''' same title shows beside it, and then answers that with Return.
+    ''' </summary>
+    Public Shared Sub Confirm(ByVal sTitle As String)
+        Dim sWindows As String = "--onlyvisible --name '" & Pattern(sTitle) & "'"
+        oAnswers.Add(Process.Start("bash", "-c ""w=$(xdotool search --sync " & sWindows & "); " &
+            "until m=$(xdotool search " & sWindows & " | grep -vx $w); do xdotool windowfocus --sync $w sleep 0.5 key Return sleep 2 || exit; done; " &
+            "xdotool windowfocus --sync $m sleep 0.5 key Return"""))
     End Sub
 
     ''' <summary>

@@ -8,6 +8,8 @@ Partial Class frmMain
         Try
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
+                ' Mono's NotifyIcon does not join the components; left to the finalizer, it fails after the display has closed.
+                NotifyIcon.Dispose()
             End If
         Finally
             MyBase.Dispose(disposing)
