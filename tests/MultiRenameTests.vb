@@ -96,11 +96,9 @@ Public Class MultiRenameTests
     End Sub
 
     ''' <summary>
-    ''' Takes the form and its tray icon away while the display still answers. Mono's NotifyIcon
-    ''' does not join the form's components, so the form's Dispose leaves it showing.
+    ''' Takes the form and its tray icon away while the display still answers.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Main.NotifyIcon.Dispose()
         Main.Dispose()
     End Sub
 
