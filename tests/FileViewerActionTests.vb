@@ -129,6 +129,13 @@ Public Class FileViewerActionTests
             Assert.True(p.WaitForExit(30000))
             Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, "lied.txt")).Trim())
 
+            Dim sNote As String = Path.Combine(s.Data, "notiz")
+            File.WriteAllText(sNote, "x")
+            p = s.Start("FileViewer.exe", "ADDLINK " & sNote)
+            Suite.ChooseHome()
+            Assert.True(p.WaitForExit(30000))
+            Assert.Equal(sNote, File.ReadAllText(Path.Combine(s.Home, "notiz.txt")).Trim())
+
             p = s.Start("FileViewer.exe", "DOADDSTARTFOLDER")
             Suite.ChooseHome()
             Assert.True(p.WaitForExit(30000))
@@ -153,7 +160,7 @@ Public Class FileViewerActionTests
     End Sub
 
     <Fact>
-    Public Sub AddLinkStandardWithoutIniAsksForTheFolderAndStoresIt()
+    Public Sub AddLinkStandardWithoutAStandardFolderAsksForItAndStoresIt()
         Using s As New Suite(False) With {.OwnHome = True}
             Dim sFile As String = Path.Combine(s.Data, "lied.mp3")
             File.WriteAllText(sFile, "x")
@@ -162,6 +169,15 @@ Public Class FileViewerActionTests
             Suite.ChooseHome()
             Suite.Answer("Programmpfad zu Gimp angeben", "/Programme/GIMP/gimp.exe")
             Assert.True(Suite.WaitFor(Function() File.Exists(s.Ini)))
+            Suite.ChooseHome()
+            Assert.True(p.WaitForExit(30000))
+            Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, "lied.txt")).Trim())
+            Assert.Contains("StandardFolder=" & s.Home & "\", File.ReadAllLines(s.Ini))
+        End Using
+        Using s As New Suite With {.OwnHome = True}
+            Dim sFile As String = Path.Combine(s.Data, "lied.mp3")
+            File.WriteAllText(sFile, "x")
+            Dim p As Process = s.Start("FileViewer.exe", "ADDLINKSTANDARD " & sFile)
             Suite.ChooseHome()
             Assert.True(p.WaitForExit(30000))
             Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, "lied.txt")).Trim())

@@ -28,11 +28,14 @@ Public Class FileViewerPageTests
     <Fact>
     Public Sub StartPageCopiesTheHtmlLinesAndLinksTheFolderLines()
         Using s As New Suite
-            File.AppendAllText(s.Ini, "<p>Willkommen</p>" & vbCrLf & "Display=Musik" & vbCrLf & "Style=color: red" & vbCrLf & s.Data & vbCrLf)
+            Dim sRock As String = Path.Combine(s.Data, "Rock 'n' Roll")
+            Directory.CreateDirectory(sRock)
+            File.AppendAllText(s.Ini, "<p>Willkommen</p>" & vbCrLf & "Display=Musik" & vbCrLf & "Style=color: red" & vbCrLf & s.Data & vbCrLf & sRock & vbCrLf)
             s.Run("FileViewer.exe", "GODIR Start")
             Dim sPage As String = s.Page()
             Assert.Contains("<p>Willkommen</p>", sPage)
             Assert.Contains("<h2 style=""color: red""><a href=""#@"" onClick=""GoDirClose('" & s.Data & "')""", sPage)
+            Assert.Contains("onClick=""GoDirClose('" & sRock.Replace("'", "\u0027") & "')""", sPage)
             Assert.Contains("Musik</a>", sPage)
             For Each sLink As String In {"DoStartOptions()"">Optionen", "Ordner Hinzufügen", "Musik Stop", "Alle Schliessen"}
                 Assert.Contains(sLink, sPage)
@@ -56,7 +59,11 @@ Public Class FileViewerPageTests
             File.WriteAllText(Path.Combine(s.Data, "options.ini"), "Title=Oben" & vbCrLf & "BackGroundColor=#102030" & vbCrLf & "TextColor=yellow" & vbCrLf & "IndexFile=yes" & vbCrLf & "ShowImages=yes" & vbCrLf)
             Dim sFolder As String = Path.Combine(s.Data, "Musik")
             Directory.CreateDirectory(Path.Combine(sFolder, "Unterordner"))
+            Dim sRock As String = Path.Combine(sFolder, "Rock 'n' Roll")
+            Directory.CreateDirectory(sRock)
             File.WriteAllText(Path.Combine(sFolder, "Verweis.txt"), s.Data)
+            File.WriteAllText(Path.Combine(sFolder, "Zurueck.txt"), s.Data & Environment.NewLine)
+            File.WriteAllText(Path.Combine(sFolder, "Rock.txt"), sRock)
             File.WriteAllText(Path.Combine(sFolder, "Lied.mp3"), "x")
             File.WriteAllText(Path.Combine(sFolder, "Bild.jpg"), "x")
             s.Run("FileViewer.exe", "GODIR " & s.Data)
@@ -64,6 +71,10 @@ Public Class FileViewerPageTests
             Dim sPage As String = s.Page()
             Assert.Contains("GoDirClose('" & Path.Combine(sFolder, "Unterordner") & "')", sPage)
             Assert.Contains("GoDirClose('" & s.Data & "')"">", sPage)
+            ' Once for the subfolder, once for the link to it.
+            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(sPage, Text.RegularExpressions.Regex.Escape("GoDirClose('" & sRock.Replace("'", "\u0027") & "')")).Count)
+            Assert.Contains("<h1>2 Dateien</h1>", sPage)
+            Assert.DoesNotContain("<a name=""Z""", sPage)
             Assert.Contains("RunFile('2," & Path.Combine(sFolder, "Lied.mp3"), sPage)
             Assert.Contains("<img src=""" & Path.Combine(sFolder, "Bild.jpg"), sPage)
             Assert.Contains("<a href=""#Z"">", sPage)
@@ -83,6 +94,24 @@ Public Class FileViewerPageTests
             Assert.Contains("onClick=""GoDirClose('/')""", s.Page())
             s.Run("FileViewer.exe", "GOLAST")
             Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & sFolder & "')""", s.Page())
+            s.Run("FileViewer.exe", "GODIR """ & sRock & """")
+            Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & sRock.Replace("'", "\u0027") & "')""", s.Page())
+            Assert.Contains("DoCmd('" & sRock.Replace("'", "\u0027") & "?'+myForm.Eingabe.value)", s.Page())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProblemNamesAreRenamedOverAnotherFileOnlyWhenAsked()
+        Using s As New Suite
+            File.WriteAllText(Path.Combine(s.Data, "Rock'n.mp3"), "neu")
+            Dim sOther As String = Path.Combine(s.Data, "Rock`n - renamed.mp3")
+            File.WriteAllText(sOther, "alt")
+            Dim p As Process = s.Start("FileViewer.exe", "GODIR " & s.Data)
+            Suite.Answer("Sub WriteFolder")
+            Suite.Answer("Datei überschreiben")
+            Assert.True(p.WaitForExit(60000))
+            Assert.Equal("alt", File.ReadAllText(sOther))
+            Assert.True(File.Exists(Path.Combine(s.Data, "Rock'n.mp3")))
         End Using
     End Sub
 

@@ -124,7 +124,7 @@ Partial Module main
                 End If
             End If
 
-            sAll.AppendLine("<H1><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" & sPath & "')" & Chr(34) & " title=" & Chr(34) & "Aktualisieren" & Chr(34) & ">" + sFolderTitle + "</a></H1>")
+            sAll.AppendLine("<H1><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" & JsArg(sPath) & "')" & Chr(34) & " title=" & Chr(34) & "Aktualisieren" & Chr(34) & ">" + System.Net.WebUtility.HtmlEncode(System.Net.WebUtility.HtmlDecode(sFolderTitle)) + "</a></H1>")
 
             Select Case sPath.ToLower
                 Case "start"
@@ -149,9 +149,9 @@ Partial Module main
                             sMySearch = sCurrentSearch.Substring((sCurrentSearch.IndexOf("?") + 1), (sCurrentSearch.Length - sCurrentSearch.IndexOf("?") - 1))
                         End If
 
-                        sAll.AppendLine("<form id=" & Chr(34) & "myForm" & Chr(34) & " name=" & Chr(34) & "myForm" & Chr(34) & " action=" & Chr(34) & "" & Chr(34) & " method=" & Chr(34) & "get" & Chr(34) & " onSubmit=" & Chr(34) & "DoCmd('" & sPath & "?'+myForm.Eingabe.value)" & Chr(34) & ">")
+                        sAll.AppendLine("<form id=" & Chr(34) & "myForm" & Chr(34) & " name=" & Chr(34) & "myForm" & Chr(34) & " action=" & Chr(34) & "" & Chr(34) & " method=" & Chr(34) & "get" & Chr(34) & " onSubmit=" & Chr(34) & "DoCmd('" & JsArg(sPath) & "?'+myForm.Eingabe.value)" & Chr(34) & ">")
                         sAll.AppendLine("Suche <input style=" & Chr(34) & "font-size: 20px;" & Chr(34) & " type=" & Chr(34) & "text" & Chr(34) & " name=" & Chr(34) & "Eingabe" & Chr(34) & " id=" & Chr(34) & "Eingabe" & Chr(34) & " value=" & Chr(34) & "" & Chr(34) & " onfocus=" & Chr(34) & "myForm.Eingabe.select()" & Chr(34) & " />")
-                        sAll.AppendLine("&nbsp;&nbsp;&nbsp;<a href=" & Chr(34) & "#" & Chr(34) & " onClick=" & Chr(34) & "DoCmd('" & sPath & "?'+myForm.Eingabe.value)" & Chr(34) & ">" & sBlack & "</a>")
+                        sAll.AppendLine("&nbsp;&nbsp;&nbsp;<a href=" & Chr(34) & "#" & Chr(34) & " onClick=" & Chr(34) & "DoCmd('" & JsArg(sPath) & "?'+myForm.Eingabe.value)" & Chr(34) & ">" & sBlack & "</a>")
                         sAll.AppendLine("</form>")
 
                     End If
@@ -189,15 +189,15 @@ Partial Module main
 
                     If bOptionFile Then
                         If sPath.EndsWith("\") Then
-                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDriveOptions('" & sPath & "')" & Chr(34) & ">Optionen</a>")
+                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDriveOptions('" & JsArg(sPath) & "')" & Chr(34) & ">Optionen</a>")
                         Else
-                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoFolderOptions('" & sPath & "')" & Chr(34) & ">Optionen</a>")
+                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoFolderOptions('" & JsArg(sPath) & "')" & Chr(34) & ">Optionen</a>")
                         End If
                     Else
                         If sPath.EndsWith("\") Then
-                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDriveOptions('" & sPath & "')" & Chr(34) & ">Optionen</a>")
+                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDriveOptions('" & JsArg(sPath) & "')" & Chr(34) & ">Optionen</a>")
                         Else
-                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoNewFolderOptions('" & sPath & "')" & Chr(34) & ">Optionen</a>")
+                            sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoNewFolderOptions('" & JsArg(sPath) & "')" & Chr(34) & ">Optionen</a>")
                         End If
                     End If
 
@@ -210,9 +210,9 @@ Partial Module main
 
                         If bOptionFile Then
                             If bFolderPlayRandom = True Then
-                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoPlayRandom('" & sPath & "')" & Chr(34) & ">Zufällig ein</a>")
+                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoPlayRandom('" & JsArg(sPath) & "')" & Chr(34) & ">Zufällig ein</a>")
                             Else
-                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoPlayRandom('" & sPath & "')" & Chr(34) & ">Zufällig aus</a>")
+                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoPlayRandom('" & JsArg(sPath) & "')" & Chr(34) & ">Zufällig aus</a>")
                             End If
                         End If
                     End If
@@ -227,9 +227,9 @@ Partial Module main
                         If sCurrentSearch.Length = 0 Then
                             If bFolderHideDirUp = False Then
                                 If bOptionFile Then
-                                    sAll.AppendLine("<p><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" + di.Parent.FullName + "')" & Chr(34) & ">" + sIconUp + "</a></p>")
+                                    sAll.AppendLine("<p><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" + JsArg(di.Parent.FullName) + "')" & Chr(34) & ">" + sIconUp + "</a></p>")
                                 Else
-                                    sAll.AppendLine("<p><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" + di.Parent.FullName + "')" & Chr(34) & ">" + sIconUp + "</a></p>")
+                                    sAll.AppendLine("<p><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "GoDirClose('" + JsArg(di.Parent.FullName) + "')" & Chr(34) & ">" + sIconUp + "</a></p>")
                                 End If
                             End If
                         End If
@@ -255,7 +255,7 @@ Partial Module main
 
                         If bFolderProtected = False Then
                             If bOptionFile = True Then
-                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDeleteFolder('" & sPath & "')" & Chr(34) & ">Ordner löschen</a>")
+                                sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoDeleteFolder('" & JsArg(sPath) & "')" & Chr(34) & ">Ordner löschen</a>")
                             End If
                         End If
                     End If
@@ -286,7 +286,7 @@ Partial Module main
             sAll.AppendLine("var evt = (evt) ? evt : ((event) ? event : null); ")
             sAll.AppendLine("var node = (evt.target) ? evt.target : ((evt.srcElement) ? evt.srcElement : null); ")
             sAll.AppendLine("if ((evt.keyCode == 13) && (node.type==" & Chr(34) & "text" & Chr(34) & "))  {")
-            sAll.AppendLine("DoCmd('" & sPath.Replace("\", "\\") & "?'+myForm.Eingabe.value)")
+            sAll.AppendLine("DoCmd('" & sPath.Replace("\", "\\").Replace("'", "\'") & "?'+myForm.Eingabe.value)")
             sAll.AppendLine("return false;")
             sAll.AppendLine("} ")
             sAll.AppendLine("}")
@@ -324,6 +324,7 @@ Partial Module main
                 myProcess.StartInfo.FileName = Environment.GetFolderPath(Environment.SpecialFolder.System) + "\mshta.exe"
                 myProcess.StartInfo.Arguments = Chr(34) + sOutputPath + Chr(34)
                 myProcess.Start()
+                myProcess.Dispose()
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Sub GoDir")

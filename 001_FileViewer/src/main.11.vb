@@ -164,10 +164,20 @@ Partial Module main
                 Next
             End If
         Else
-            ' With no settings file, only these two are reset. Every other folder field keeps what
-            ' the previous call left.
+            ' With no settings file, every folder field gets its start value, so nothing of a
+            ' folder read before is written into this one.
             bFolderPlay = False
             bFolderHideDirUp = False
+            sFolderTitle = ""
+            sFolderBackgroundImage = "no"
+            sFolderTextColor = "black"
+            sFolderBackGroundColor = "white"
+            bFolderIndexDir = False
+            bFolderIndexFile = False
+            bFolderShowImages = True
+            bFolderPlayRandom = False
+            bFolderProtected = False
+            bCloseWindow = True
 
         End If
 
@@ -203,7 +213,7 @@ Partial Module main
                         ' The target is everything after the first "=".
                         sUrlTarget = sTemp.Substring(sTemp.IndexOf("=") + 1, sTemp.Length - sTemp.IndexOf("=") - 1)
                     Else
-                        sUrlTarget = sTemp.Substring(11, sTemp.Length - 4)
+                        sUrlTarget = sTemp.Substring(4, sTemp.Length - 4)
                     End If
                 End If
 
@@ -225,6 +235,8 @@ Partial Module main
         ' Returns the whole file as one string decoded by BinaryReader's default UTF-8.
         Dim sValue As String = New String(oBinaryReader.ReadChars(oFileInfo.Length))
         sResult = sValue
+        oBinaryReader.Close()
+        oFileStream.Close()
         Return sResult
     End Function
 
@@ -238,11 +250,12 @@ Partial Module main
         Dim oBinaryReader As New BinaryReader(oFileStream)
         Dim oFileInfo As New FileInfo(sFileName)
 
-        ' ID3v1 tags sit in the last 128 bytes. A file shorter than that gives a negative
-        ' position, which FileStream rejects with an exception.
+        ' ID3v1 tags sit in the last 128 bytes. A file shorter than that has no tag.
         Dim iStart As Integer = oFileInfo.Length - 128
-        oFileStream.Position = iStart
-        sComment = New String(oBinaryReader.ReadChars(3))
+        If iStart >= 0 Then
+            oFileStream.Position = iStart
+            sComment = New String(oBinaryReader.ReadChars(3))
+        End If
 
         ' The marker is accepted in any case.
         If sComment.ToUpper = "TAG" Then
@@ -265,14 +278,16 @@ Partial Module main
         Dim oFileInfo As New FileInfo(sFileName)
 
         Dim iStart As Integer = oFileInfo.Length - 128
-        oFileStream.Position = iStart
-        sComment = New String(oBinaryReader.ReadChars(3))
+        If iStart >= 0 Then
+            oFileStream.Position = iStart
+            sComment = New String(oBinaryReader.ReadChars(3))
+        End If
 
         If sComment.ToUpper = "TAG" Then
             oFileStream.Position = iStart + 33
-            sArtist = New String(oBinaryReader.ReadChars(30))
+            sArtist = New String(oBinaryReader.ReadChars(30)).Trim(ControlChars.NullChar, " "c)
             oFileStream.Position = iStart + 63
-            sAlbum = New String(oBinaryReader.ReadChars(30))
+            sAlbum = New String(oBinaryReader.ReadChars(30)).Trim(ControlChars.NullChar, " "c)
             If sArtist = "" Then sArtist = "&nbsp;"
             If sAlbum = "" Then sAlbum = "&nbsp;"
 
@@ -281,6 +296,8 @@ Partial Module main
             sAlbum = "&nbsp;"
             sArtist = "&nbsp;"
         End If
+        oBinaryReader.Close()
+        oFileStream.Close()
 
         sSong = sFileName
 

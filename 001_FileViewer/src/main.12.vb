@@ -323,7 +323,7 @@ Partial Module main
     End Sub
 
     Private Function JsArg(ByVal sValue As String) As String
-        Return WebUtility.HtmlEncode(sValue.Replace("'", "\u0027"))
+        Return WebUtility.HtmlEncode(sValue.Replace("\", "\\").Replace("'", "\u0027"))
     End Function
 
     ''' <summary>

@@ -35,7 +35,7 @@ Partial Module main
 
         ' Drops a zero fraction, e.g. 2048 becomes "2.00 KB" and then "2 KB"; 1536 stays "1.50
         ' KB".
-        sRet = sRet.Replace(".00", "")
+        sRet = sRet.Replace(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "00", "")
         Return sRet
     End Function
 
@@ -47,8 +47,8 @@ Partial Module main
         Else
             sFN = link.Substring(link.LastIndexOfAny({"\"c, "/"c}) + 1, link.Length - link.LastIndexOfAny({"\"c, "/"c}) - 1)
             ' A file's link takes its name with the last extension swapped for .txt, e.g.
-            ' report.pdf gives report.txt.
-            sFN = sFN.Substring(0, sFN.LastIndexOf(".")) & ".txt"
+            ' report.pdf gives report.txt; a name without one gets .txt added.
+            sFN = sFN.Substring(0, If(sFN.LastIndexOf(".") >= 0, sFN.LastIndexOf("."), sFN.Length)) & ".txt"
         End If
 
         'mappa kiválasztása:

@@ -28,7 +28,7 @@ Partial Module main
             ' running a command.
             If bStart Then
                 Dim sIni As String = sMyPath & sMyName & ".ini"
-                If File.Exists(sIni) Then
+                If File.Exists(sIni) AndAlso GetValue("StandardFolder") <> "" Then
                     sStandardOrdner = GetValue("StandardFolder")
                 Else
                     sStandardOrdner = sMyPath
@@ -723,7 +723,7 @@ Partial Module main
                             ElseIf ext = ".url" Then
                                 Process.Start(GetUrlFile(sPlayParam))
                             ElseIf ext = ".htm" OrElse ext = ".html" Then
-                                GoFile(sParam)
+                                GoFile(sPlayParam)
                             Else
                                 MsgBox("Unbekannter Dateityp" & vbNewLine & vbNewLine & sPlayParam, MsgBoxStyle.Exclamation, "RUNFILE - main")
                             End If

@@ -150,7 +150,7 @@ Partial Module main
             ' Bitmap
             Case ".jpg", ".png", ".bmp", ".gif"
                 sb.AppendLine("<div align=" & g & "center" & g & ">")
-                sb.AppendLine("<img src=" & g & System.Net.WebUtility.HtmlEncode(sFileName) & g & "border" & g & "0" & g & " width=" & g & "90%" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sExt) & g & "  />")
+                sb.AppendLine("<img src=" & g & System.Net.WebUtility.HtmlEncode(sFileName) & g & " border=" & g & "0" & g & " width=" & g & "90%" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sExt) & g & "  />")
                 sb.AppendLine("</div>")
 
             ' Textdatei
@@ -161,6 +161,7 @@ Partial Module main
 
                 ' Dateiinhalt lesen
                 sContent = System.IO.File.ReadAllText(sFileName, System.Text.Encoding.UTF8)
+                sContent = sContent.Replace("&", "&amp;")
                 sContent = sContent.Replace("<", "&lt")
                 sContent = sContent.Replace(">", "&gt")
                 sb.AppendLine("<pre>" & sContent & "</pre>")
@@ -248,9 +249,9 @@ Partial Module main
 
                     sb.AppendLine("<td width=" & g & "" & g & ">")
 
-                    sb.AppendLine("<h2><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & d.Name & "')" & g & ">")
+                    sb.AppendLine("<h2><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(d.Name) & "')" & g & ">")
 
-                    sb.AppendLine(sFolder & d.VolumeLabel & "&nbsp;(" & d.Name.ToString.Replace("\", "") & ")</a></h2>")
+                    sb.AppendLine(sFolder & System.Net.WebUtility.HtmlEncode(d.VolumeLabel) & "&nbsp;(" & d.Name.ToString.Replace("\", "") & ")</a></h2>")
 
                     sb.AppendLine("</td>")
 

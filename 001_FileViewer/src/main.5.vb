@@ -106,14 +106,14 @@ aa:
 
         ElseIf Directory.Exists(sTyp) = True Then
           ' Without a display name, the folder path itself is shown.
-          If sDisplayName = "" Then sDisplayName = sTyp
+          If sDisplayName = "" Then sDisplayName = System.Net.WebUtility.HtmlEncode(sTyp)
           If sStyle = "" Then
-            sb.AppendLine("<h2><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & sTyp & "')" & g & " title=" & g & sTyp & g & ">" & sIconDir & sDisplayName & "</a>")
-            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & sTyp & "')" & g & " title=" & g & sTyp & g & ">" & sIconExplore & "</a>")
+            sb.AppendLine("<h2><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(sTyp) & "')" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sTyp) & g & ">" & sIconDir & sDisplayName & "</a>")
+            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(sTyp) & "')" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sTyp) & g & ">" & sIconExplore & "</a>")
             sb.AppendLine("</h2>")
           Else
-            sb.AppendLine("<h2 style=" & g & sStyle & g & "><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & sTyp & "')" & g & " title=" & g & sTyp & g & ">" & sIconDir & sDisplayName & "</a>")
-            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & sTyp & "')" & g & " title=" & g & sTyp & g & ">" & sIconExplore & "</a>")
+            sb.AppendLine("<h2 style=" & g & sStyle & g & "><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(sTyp) & "')" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sTyp) & g & ">" & sIconDir & sDisplayName & "</a>")
+            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(sTyp) & "')" & g & " title=" & g & System.Net.WebUtility.HtmlEncode(sTyp) & g & ">" & sIconExplore & "</a>")
             sb.AppendLine("</h2>")
           End If
           sDisplayName = ""

@@ -21,7 +21,7 @@ Partial Module main
         Dim bIsFolder As Boolean
         Dim bFolderFound As Boolean
 
-        sIconLnk = "<img src=" & Chr(34) & "lnk.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Musik" & Chr(34) & ">"
+        sIconLnk = "<img src=" & Chr(34) & "lnk.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Verknüpfung" & Chr(34) & ">"
         sIconLuft = "<img src=" & Chr(34) & "luft.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Unbekannte Datei" & Chr(34) & ">"
 
         sb.AppendLine("<table " & "width=" & Chr(34) & "100%" & Chr(34) & " border=" & Chr(34) & "0" & Chr(34) & " cellspacing=" & Chr(34) & "0" & Chr(34) & " bordercolor=" & Chr(34) & sFolderTextColor & Chr(34) & ">")
@@ -62,7 +62,7 @@ Partial Module main
                         '+ nur wenn sie nicht größer als 1 KB ist
                         If oFile.Extension.ToLower = ".txt" Then
                             If oFile.Length < 1024 Then
-                                If System.IO.Directory.Exists(File.ReadAllText(oFile.FullName)) Then
+                                If System.IO.Directory.Exists(File.ReadAllText(oFile.FullName).TrimEnd(ControlChars.Cr, ControlChars.Lf)) Then
                                     bFolderFound = False
                                 End If
                             End If
@@ -178,7 +178,7 @@ Partial Module main
                                 'nur den ersten Datenbock prüfen
                                 For Each item In ar
                                     If Not IO.Directory.Exists(item.ToString()) Then
-                                        Dim strItem As String = WebUtility.HtmlEncode(item.ToString())
+                                        Dim strItem As String = JsArg(item.ToString())
                                         If IO.File.Exists(item.ToString()) Then
 
                                             bIsFileLink = True
@@ -188,8 +188,8 @@ Partial Module main
 
                                             sb.AppendLine("<td>" & sIconLuft & "</td>")
 
-                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
-                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
                                             sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & strItem & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                                             'für Überblicks-Seite
@@ -202,22 +202,22 @@ Partial Module main
                                         Else
 
 
-                                            sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLuft & oFile.Name & "</a></td>")
+                                            sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLuft & oFile.Name & "</a></td>")
                                             sb.AppendLine("<td>" & sIconLuft & "</td>")
 
-                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
-                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                            sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
                                             sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & strItem & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
                                         End If
                                     End If
                                 Next
                             Else
                                 'Das Einzige was bleibt. (Wenn .txt aber keinen Ordner-Namen hat z.B. News.txt;Beides)
-                                sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconLuft & oFile.Name & "</a></td>")
-                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
-                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
-                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconLuft & oFile.Name & "</a></td>")
+                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
                             End If
 
 
@@ -226,52 +226,52 @@ Partial Module main
                             Select Case oFile.Extension.ToLower
                                 Case ".css", ".php", ".as", ".jpg", ".png", ".bmp"
                                     'Bilder/Programm-Dateien
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
 
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                                 Case ".lnk"
 
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunProcess('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconLnk & strName.Substring(0, strName.Length - 4) & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunProcess('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconLnk & strName.Substring(0, strName.Length - 4) & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                                 Case ".exe", ".url", ".hta", ".vbs", ".swf", ".pdf"
 
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunProcess('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunProcess('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                                 Case ".mp3"
 
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunFile('" & nCounter.ToString & "," & oFile.FullName & "' )" & Chr(34) & " Title=" & Chr(34) & oFile.FullName & Chr(34) & ">" & sIconNote & strName & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunFile('" & nCounter.ToString & "," & JsArg(oFile.FullName) & "' )" & Chr(34) & " Title=" & Chr(34) & oFile.FullName & Chr(34) & ">" & sIconNote & strName & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
 
                                     'für Überblicks-Seite
@@ -279,27 +279,27 @@ Partial Module main
 
                                 Case ".wma", ".m3u", ".wav", ".mp4", ".flv", ".m4a", ".avi", ".mpg", ".webm", ".wmv"
                                     'Video/ audio
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunFile('" & nCounter.ToString & "," & oFile.FullName & "' )" & Chr(34) & ">" & sIconNote & strName & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "RunFile('" & nCounter.ToString & "," & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconNote & strName & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                                 Case Else
                                     'Sonstige
-                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
+                                    sb.AppendLine("<td><a id=" & Chr(34) & "FILE" & nCounter.ToString & Chr(34) & " href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconLuft & strName & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AppendFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconPlay & "</a></td>")
                                     If Not bIsFolder Then
-                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & oFile.FullName & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
+                                        sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "AddLink('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconLink & "</a></td>")
                                     Else
                                         sb.AppendLine("<td>" & sIconLuft & "</td>")
                                     End If
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
-                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & oFile.FullName & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">" & sIconShow & "</a></td>")
+                                    sb.AppendLine("<td><a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "Explore('" & JsArg(oFile.FullName) & "' )" & Chr(34) & ">" & sIconExplore & "</a></td>")
 
                             End Select
 
@@ -319,7 +319,7 @@ Partial Module main
                                 sb.AppendLine("<tr>")
                                 sb.AppendLine("<td></td>")
                                 sb.AppendLine("<td>")
-                                sb.AppendLine("<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & oFile.FullName & "')" & Chr(34) & ">")
+                                sb.AppendLine("<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoShowFile('" & JsArg(oFile.FullName) & "')" & Chr(34) & ">")
                                 sb.AppendLine("<img src=" & Chr(34) & oFile.FullName & Chr(34) & " width=" & Chr(34) & "450px" & Chr(34) & "height=" & Chr(34) & "300px" & Chr(34) & " border=" & Chr(34) & "0px" & Chr(34) & " title=" & Chr(34) & oFile.FullName & Chr(34) & " />")
                                 sb.AppendLine("</a>")
                                 sb.AppendLine("</td>")

@@ -97,10 +97,10 @@ Partial Module main
                 sb.AppendLine("<h1>" & nAnzahlLinks & " Ordner</h1>")
                 sb.AppendLine("<p>")
                 If sPath.EndsWith("\") Then
-                    sb.AppendLine("<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & sPath & "')" & g & ">Neuen Ordner erstellen</a>")
+                    sb.AppendLine("<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & JsArg(sPath) & "')" & g & ">Neuen Ordner erstellen</a>")
                 Else
-                    sb.AppendLine("<a href=" & g & "#" & g & " onClick=" & g & "DoAddFolder('" & sPath & "')" & g & ">Ordner anhängen</a>")
-                    sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & sPath & "')" & g & ">Neuen Ordner erstellen</a>")
+                    sb.AppendLine("<a href=" & g & "#" & g & " onClick=" & g & "DoAddFolder('" & JsArg(sPath) & "')" & g & ">Ordner anhängen</a>")
+                    sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & JsArg(sPath) & "')" & g & ">Neuen Ordner erstellen</a>")
                 End If
                 sb.AppendLine("</p>")
                 sb.AppendLine("<hr />")
@@ -108,8 +108,8 @@ Partial Module main
                 sb.AppendLine("")
             Else
                 sb.AppendLine("<p>")
-                sb.AppendLine("<a href=" & g & "#" & g & " onClick=" & g & "DoAddFolder('" & sPath & "')" & g & ">Ordner anhängen</a>")
-                sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & sPath & "')" & g & ">Neuen Ordner erstellen</a>")
+                sb.AppendLine("<a href=" & g & "#" & g & " onClick=" & g & "DoAddFolder('" & JsArg(sPath) & "')" & g & ">Ordner anhängen</a>")
+                sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoNewFolder('" & JsArg(sPath) & "')" & g & ">Neuen Ordner erstellen</a>")
 
                 sb.AppendLine("</p>")
                 sb.AppendLine("<hr />")
@@ -144,12 +144,12 @@ Partial Module main
                                     sb.AppendLine("&nbsp;")
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("<td>")
-                                    sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & line.ToString & "')" & g & ">" & sIconDir & sTitle & "</a></h2>")
+                                    sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(line.ToString) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(sTitle) & "</a></h2>")
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("<td>")
-                                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & line.ToString & "')" & g & ">" & sIconPlay & "</a>")
-                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoShowFile('" & File.FullName & "')" & g & ">" & sIconShow & "</a>")
-                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & line.ToString & "')" & g & ">" & sIconExplore & "</a>")
+                                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(line.ToString) & "')" & g & ">" & sIconPlay & "</a>")
+                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoShowFile('" & JsArg(File.FullName) & "')" & g & ">" & sIconShow & "</a>")
+                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(line.ToString) & "')" & g & ">" & sIconExplore & "</a>")
                                     sb.AppendLine("</p>")
                                     sb.AppendLine("</tr>")
 
@@ -162,12 +162,12 @@ Partial Module main
                                     sb.AppendLine("&nbsp;")
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("<td>")
-                                    sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & line.ToString & "')" & g & ">" & sIconDir & sTitle & "</a></h2>")
+                                    sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & JsArg(line.ToString) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(sTitle) & "</a></h2>")
                                     sb.AppendLine("</td>")
                                     sb.AppendLine("<td>")
-                                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & line.ToString & "')" & g & ">" & sIconPlay & "</a>")
-                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoShowFile('" & File.FullName & "')" & g & ">" & sIconShow & "</a>")
-                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & line.ToString & "')" & g & ">" & sIconExplore & "</a>")
+                                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(line.ToString) & "')" & g & ">" & sIconPlay & "</a>")
+                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoShowFile('" & JsArg(File.FullName) & "')" & g & ">" & sIconShow & "</a>")
+                                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(line.ToString) & "')" & g & ">" & sIconExplore & "</a>")
                                     sb.AppendLine("</p>")
                                     sb.AppendLine("</tr>")
                                     sb.AppendLine("</td>")
@@ -211,15 +211,15 @@ Partial Module main
                     sb.AppendLine("<td>")
                     Dim sExtra As String = ""
                     If bCloseWindow = True Then
-                        sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & directoryP.FullName & "')" & g & ">" & sIconDir & directoryP.Name & "</a></h2>")
+                        sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(directoryP.Name) & "</a></h2>")
                     Else
-                        sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & directoryP.FullName & "')" & g & ">" & sIconDir & directoryP.Name & "</a></h2>")
+                        sb.AppendLine("<h2><a style=" & g & "clear:both;float:left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(directoryP.Name) & "</a></h2>")
                     End If
                     sb.AppendLine("</td>")
                     sb.AppendLine("<td width=" & g & "144px" & g & ">")
-                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & directoryP.FullName & "')" & g & ">" & sIconPlay & "</a>")
-                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & directoryP.FullName & "')" & g & ">" & sIconLink & "</a>")
-                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & directoryP.FullName & "')" & g & ">" & sIconExplore & "</a>")
+                    sb.AppendLine("<p>&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconPlay & "</a>")
+                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconLink & "</a>")
+                    sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconExplore & "</a>")
                     sb.AppendLine("</p>")
                     sb.AppendLine("</td>")
                     sb.AppendLine("</tr>")
@@ -232,12 +232,12 @@ Partial Module main
                             sb.AppendLine("&nbsp;")
                             sb.AppendLine("</td>")
                             sb.AppendLine("<td>")
-                            sb.AppendLine("<h2><a style=" & g & "clear: both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & directoryP.FullName & "')" & g & ">" & sIconDir & directoryP.Name & "</a></h2>")
+                            sb.AppendLine("<h2><a style=" & g & "clear: both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(directoryP.Name) & "</a></h2>")
                             sb.AppendLine("</td>")
                             sb.AppendLine("<td width=" & g & "144px" & g & ">")
-                            sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & directoryP.FullName & "')" & g & ">" & sIconPlay & "</a>")
-                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & directoryP.FullName & "')" & g & ">" & sIconLink & "</a>")
-                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & directoryP.FullName & "')" & g & ">" & sIconExplore & "</a>")
+                            sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconPlay & "</a>")
+                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconLink & "</a>")
+                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconExplore & "</a>")
                             sb.AppendLine("</p>")
                             sb.AppendLine("</td>")
                             sb.AppendLine("</tr>")
@@ -248,12 +248,12 @@ Partial Module main
                             sb.AppendLine("&nbsp;")
                             sb.AppendLine("</td>")
                             sb.AppendLine("<td>")
-                            sb.AppendLine("<h2><a style=" & g & "clear: both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & directoryP.FullName & "')" & g & ">" & sIconDir & directoryP.Name & "</a></h2>")
+                            sb.AppendLine("<h2><a style=" & g & "clear: both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(directoryP.Name) & "</a></h2>")
                             sb.AppendLine("</td>")
                             sb.AppendLine("<td width=" & g & "144px" & g & ">")
-                            sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & directoryP.FullName & "')" & g & ">" & sIconPlay & "</a>")
-                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & directoryP.FullName & "')" & g & ">" & sIconLink & "</a>")
-                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & directoryP.FullName & "')" & g & ">" & sIconExplore & "</a>")
+                            sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconPlay & "</a>")
+                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconLink & "</a>")
+                            sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconExplore & "</a>")
                             sb.AppendLine("</p>")
                             sb.AppendLine("</td>")
                             sb.AppendLine("</tr>")
@@ -265,12 +265,12 @@ Partial Module main
                         sb.AppendLine("&nbsp;")
                         sb.AppendLine("</td>")
                         sb.AppendLine("<td>")
-                        sb.AppendLine("<h2><a style=" & g & "clear:both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & directoryP.FullName & "')" & g & ">" & sIconDir & directoryP.Name & "</a></h2>")
+                        sb.AppendLine("<h2><a style=" & g & "clear:both; float: left" & g & " href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconDir & System.Net.WebUtility.HtmlEncode(directoryP.Name) & "</a></h2>")
                         sb.AppendLine("</td>")
                         sb.AppendLine("<td width=" & g & "144px" & g & ">")
-                        sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & directoryP.FullName & "')" & g & ">" & sIconPlay & "</a>")
-                        sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & directoryP.FullName & "')" & g & ">" & sIconLink & "</a>")
-                        sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & directoryP.FullName & "')" & g & ">" & sIconExplore & "</a>")
+                        sb.AppendLine("<p>&nbsp;&nbsp;<a  href=" & g & "#@" & g & " onClick=" & g & "RunDir('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconPlay & "</a>")
+                        sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "AddLink('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconLink & "</a>")
+                        sb.AppendLine("&nbsp;&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "Explore('" & JsArg(directoryP.FullName) & "')" & g & ">" & sIconExplore & "</a>")
                         sb.AppendLine("</p>")
                         sb.AppendLine("</td>")
                         sb.AppendLine("</tr>")
@@ -283,7 +283,7 @@ Partial Module main
             For Each File As FileInfo In files
                 If File.Extension.ToLower = ".txt" Then
                     If File.Length < 1024 Then
-                        If Directory.Exists(System.IO.File.ReadAllText(File.FullName)) Then
+                        If Directory.Exists(System.IO.File.ReadAllText(File.FullName).TrimEnd(ControlChars.Cr, ControlChars.Lf)) Then
                             nAnzahlFiles = nAnzahlFiles - 1
                         End If
                     End If
@@ -296,9 +296,9 @@ Partial Module main
                 Else
                     sb.AppendLine("<h1>" & nAnzahlFiles & " Dateien</h1>")
                     If sPath.EndsWith("\") = False Then
-                        sb.AppendLine("<a href=" & g & "#@" & g & " onClick=" & g & "DoMultiRename('" & sPath & "')" & g & ">Alle Umbenennen</a>")
-                        sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoMultiMove('" & sPath & "')" & g & ">Alle Verschieben</a>")
-                        sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoMoveHere('" & sPath & "')" & g & ">Dateien hierher verschieben</a>")
+                        sb.AppendLine("<a href=" & g & "#@" & g & " onClick=" & g & "DoMultiRename('" & JsArg(sPath) & "')" & g & ">Alle Umbenennen</a>")
+                        sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoMultiMove('" & JsArg(sPath) & "')" & g & ">Alle Verschieben</a>")
+                        sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoMoveHere('" & JsArg(sPath) & "')" & g & ">Dateien hierher verschieben</a>")
                     End If
                     sb.AppendLine("<hr />")
                 End If
@@ -324,7 +324,7 @@ Partial Module main
                                 sNewName = sNewName.Replace("&", "and")
                                 sNewName &= " - renamed" & ext
                                 Try
-                                    If System.IO.File.Exists(File.Directory.FullName & "\" & sNewName) Then
+                                    If System.IO.File.Exists(File.Directory.FullName & "\" & sNewName) AndAlso MsgBox(sNewName & vbNewLine & vbNewLine & "Diese Datei gibt es schon. Überschreiben?", vbYesNo Or vbDefaultButton2, "Datei überschreiben") = MsgBoxResult.Yes Then
                                         System.IO.File.Delete(File.Directory.FullName & "\" & sNewName)
                                     End If
                                     My.Computer.FileSystem.RenameFile(File.FullName, sNewName)
@@ -345,8 +345,8 @@ Partial Module main
             WriteHeader(sb, sPath, New headerInfo(sFolderTitle, "1024,768", "normal", sFolderBackgroundImage, sFolderBackGroundColor, sFolderTextColor, "favicon.ico", "yes", "yes", "no"), True)
             sb.AppendLine("<BODY ONLOAD=" & g & "AppStart()" & g & ">")
             sb.AppendLine("<a name=" & g & "#_top" & g & "></a>")
-            sb.AppendLine("<H1>" & sFolderTitle & "</H1>")
-            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & di.Parent.FullName & "')" & g & ">Zurück</a>")
+            sb.AppendLine("<H1>" & System.Net.WebUtility.HtmlEncode(System.Net.WebUtility.HtmlDecode(sFolderTitle)) & "</H1>")
+            sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(If(di.Parent Is Nothing, "", di.Parent.FullName)) & "')" & g & ">Zurück</a>")
             sb.AppendLine("<h2>Error: " & sExtension & "</h2><p>" & ex.Message & "</p>")
             bFolderError = True
         End Try

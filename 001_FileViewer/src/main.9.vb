@@ -152,7 +152,7 @@ Partial Module main
                     If sFolderTitle.Length = 0 Then
                         sFolderTitle = sPath
                     Else
-                        sFolderTitle = sFolderTitle & " (" & sPath.Replace(":\", "") & ")"
+                        sFolderTitle = sFolderTitle & " (" & dirInfo.FullName.Replace(":\", "") & ")"
                     End If
 
                     sFolderBackgroundImage = "no"
