@@ -39,8 +39,14 @@ Public Class HTAWriterTests
             WriteMp3(Path.Combine(s.Data, "ohne.mp3"))
             File.WriteAllText(Path.Combine(s.Data, "liste.m3u"), "#EXTM3U" & vbCrLf & "#EXTINF" & vbCrLf & "\MP3\__Band\lied.mp3" & vbCrLf)
             File.WriteAllText(Path.Combine(s.Data, "bild.jpg"), "x")
+            File.WriteAllText(Path.Combine(s.Data, "kurz.m3u"), "#EXTM3U" & vbCrLf)
+            File.WriteAllText(Path.Combine(s.Data, "einzel.m3u"), "#EXTM3U" & vbCrLf & "#EXTINF" & vbCrLf & "\MP3\lied.mp3" & vbCrLf)
+            File.WriteAllText(Path.Combine(s.Data, "klein.mp3"), "x")
             s.Run("HTAWriter.exe", "GODIR " & s.Data)
             Dim sPage As String = Page(s)
+            For Each sName As String In {">kurz</a>", ">einzel</a>", ">klein.mp3</a>"}
+                Assert.Contains(sName, sPage)
+            Next
             Assert.Contains("<strong>_Z_</strong>", sPage)
             Assert.Contains("GoDir('" & s.Dir & "')", sPage)
             Assert.Contains("GoDir('" & Path.Combine(s.Data, "Alben") & "')"">Alben</a>", sPage)

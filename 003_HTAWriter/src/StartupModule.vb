@@ -162,8 +162,15 @@ Module StartupModule
                     SEARCHPATTERN = sLastDoCmd
                 End If
                 Try
-                    MyDirs = di.GetDirectories(SEARCHPATTERN, SearchOption)
-                    MyFiles = di.GetFiles(SEARCHPATTERN, SearchOption)
+                    If SearchOption = IO.SearchOption.AllDirectories Then
+                        Dim FoundDirs As New List(Of DirectoryInfo), FoundFiles As New List(Of FileInfo)
+                        FindAll(di, SEARCHPATTERN, FoundDirs, FoundFiles)
+                        MyDirs = FoundDirs.ToArray()
+                        MyFiles = FoundFiles.ToArray()
+                    Else
+                        MyDirs = di.GetDirectories(SEARCHPATTERN, SearchOption)
+                        MyFiles = di.GetFiles(SEARCHPATTERN, SearchOption)
+                    End If
                     For Each dir In MyDirs
                         If dir.FullName.IndexOf("'") >= 0 Then
                             objStreamWriter.WriteLine("<p><a href=" & q & "#@" & q & " onClick=" & q & "RunFile('')" & q & ">" & dir.Name & "</a></p>")
@@ -277,6 +284,18 @@ Module StartupModule
         End If
 
     End Sub
+    ' Searches the folder and all below it, leaving out each folder that cannot be read instead
+    ' of ending the whole search there.
+    Private Sub FindAll(ByVal di As DirectoryInfo, ByVal sPattern As String, ByVal FoundDirs As List(Of DirectoryInfo), ByVal FoundFiles As List(Of FileInfo))
+        Try
+            FoundDirs.AddRange(di.GetDirectories(sPattern))
+            FoundFiles.AddRange(di.GetFiles(sPattern))
+            For Each dir As DirectoryInfo In di.GetDirectories()
+                FindAll(dir, sPattern, FoundDirs, FoundFiles)
+            Next
+        Catch ex As UnauthorizedAccessException
+        End Try
+    End Sub
     Private Sub GetM3uTag(ByVal sFileName As String)
         Dim objFileStream As New FileStream(sFileName, FileMode.Open, FileAccess.Read)
         Dim objStreamReader As New StreamReader(objFileStream)
@@ -284,7 +303,7 @@ Module StartupModule
         objStreamReader.BaseStream.Seek(0, SeekOrigin.Begin)
         objStreamReader.ReadLine()
         objStreamReader.ReadLine()
-        sM3uContent = objStreamReader.ReadLine
+        sM3uContent = If(objStreamReader.ReadLine, "")
         objStreamReader.Close()
         song = sM3uContent
         album = "&nbsp;"
@@ -292,7 +311,7 @@ Module StartupModule
         If sM3uContent.StartsWith("\MP3\") Then
             song = "D:" & song
             sM3uContent = sM3uContent.Substring(5)
-            sM3uContent = sM3uContent.Substring(0, sM3uContent.IndexOf("\"))
+            sM3uContent = sM3uContent.Substring(0, If(sM3uContent.IndexOf("\") >= 0, sM3uContent.IndexOf("\"), sM3uContent.Length))
             If sM3uContent.StartsWith("__") Then
                 artist = WebUtility.HtmlEncode(sM3uContent.Substring(2))
             End If
@@ -306,8 +325,10 @@ Module StartupModule
         Dim nTagStartPos As Integer
 
         nTagStartPos = fi.Length - 128
-        fs.Position = nTagStartPos
-        sTag = New String(br.ReadChars(3))
+        If nTagStartPos >= 0 Then
+            fs.Position = nTagStartPos
+            sTag = New String(br.ReadChars(3))
+        End If
 
         If sTag.ToUpper = "TAG" Then
             fs.Position = nTagStartPos + 33
@@ -324,6 +345,8 @@ Module StartupModule
             album = "&nbsp;"
             artist = "&nbsp;"
         End If
+        br.Close()
+        fs.Close()
         song = sFileName
     End Sub
     Private Sub PlayMp3(ByVal sFileName As String)
