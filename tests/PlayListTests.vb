@@ -75,9 +75,10 @@ Public Class PlayListTests
     End Sub
 
     <Fact>
-    Public Sub EndsWithMarkZeroWhenNoVlcRuns()
+    Public Sub EndsWithMarkZeroAndLeavesTheScrollPositionWhenNoVlcRuns()
         Using s As New Suite
             File.WriteAllText(Path.Combine(s.Temp, "current.txt"), "1," & WriteList(s, s.Data, "a.mp3"))
+            File.WriteAllText(Path.Combine(s.Temp, s.Data.Replace("/", "_") & ".tmp"), "120")
             Dim p As Process = s.Start("PlayList.exe", "")
             Assert.True(Suite.WaitFor(Function() Marker(s, s.Data) = "scroll300"))
             For Each v As Process In Process.GetProcessesByName("vlc")
@@ -85,6 +86,7 @@ Public Class PlayListTests
             Next
             Assert.True(Suite.WaitFor(Function() Marker(s, s.Data) = "mark0"))
             Assert.True(p.WaitForExit(30000))
+            Assert.Equal("120", Marker(s, s.Data))
         End Using
     End Sub
 

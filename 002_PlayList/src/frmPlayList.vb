@@ -35,9 +35,12 @@ Public Class frmPlayList
         ' Without bEnde this only hides the window.
         If sTempFile.Length = 0 Then Me.Close()
 
+        ' The scroll position is written after the close, whose handler writes "mark0", and is
+        ' the last the program writes.
         If bEnde Then
-            IO.File.WriteAllText(sTempFile & "tmp", nScrollTop.ToString())
             Me.Close()
+            IO.File.WriteAllText(sTempFile & "tmp", nScrollTop.ToString())
+            Exit Sub
         End If
 
         Dim vtProcess() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("vlc")
@@ -112,6 +115,11 @@ Public Class frmPlayList
         Dim nLine As Integer
 
         sLines = IO.File.ReadAllText(sNowPlayingFile)
+        ' A now-playing file that cannot be read (its writer still holds it) keeps the list.
+        If sLines Is Nothing Then
+            Timer1.Enabled = True
+            Exit Sub
+        End If
 
         ' Expected content is "index,base path". Without a comma the current list is kept and
         ' nIndex keeps its value.
@@ -315,10 +323,11 @@ Public Class frmPlayList
                 ' window.
                 Proc.StartInfo.Arguments = "--one-instance """ & fiFile.FullName & """"
                 Proc.Start()
+                Proc.Dispose()
             End If
 
             ' The string plus 1 is added numerically, so item 0 shows as "Song 1".
-            NotifyIcon.Text = "Song " & (nSelected.ToString() + 1) & " von " & (lbPlaylist.Items.Count - 1).ToString
+            NotifyIcon.Text = "Song " & (nSelected.ToString() + 1) & " von " & lbPlaylist.Items.Count.ToString
             If bPlayRandom Then
                 NotifyIcon.Text = "Zufällige Wiedergabe"
             End If
