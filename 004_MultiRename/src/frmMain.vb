@@ -17,7 +17,7 @@ Public Class frmMain
                 Try
                     ' Files whose proposed name equals the current one are skipped and not
                     ' counted.
-                    If Not sNew = sPath & Path.DirectorySeparatorChar & sOld Then
+                    If Not sNew = Path.Combine(sPath, sOld) Then
                         ' Value holds the current full path and Display the proposed name with
                         ' extension. RenameFile takes a full path plus a bare file name.
                         My.Computer.FileSystem.RenameFile(sNew, sOld)
