@@ -146,9 +146,9 @@ Partial Module main
                     bFolderIndexDir = False
                     bFolderPlay = False
                     bFolderHideDirUp = False
-                    Dim drive As New DriveInfo(dirInfo.FullName)
-                    sFolderTitle = drive.VolumeLabel
-                    ' With an empty volume label, the title falls back to the full path.
+                    ' A network share has no drive and no label. With an empty label, the title
+                    ' falls back to the full path.
+                    sFolderTitle = If(dirInfo.FullName.StartsWith("\\"), "", New DriveInfo(dirInfo.FullName).VolumeLabel)
                     If sFolderTitle.Length = 0 Then
                         sFolderTitle = sPath
                     Else
