@@ -110,7 +110,7 @@ Public Class PlayListTests
             File.Delete(s.Record)
             ClickTray("3", "mousemove 57 57 click 1")
             Assert.True(Suite.WaitFor(Function() s.Recorded().Contains("mshta " & s.Temp & "\@.hta")))
-            Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & s.Data.Replace("/", "\") & "')""", File.ReadAllText(Path.Combine(s.Temp, "@.hta")))
+            Assert.Contains("<H1><a href=""#@"" onClick=""GoDirClose('" & s.Data.Replace("/", "\\") & "')""", File.ReadAllText(Path.Combine(s.Temp, "@.hta")))
             Assert.True(Suite.WaitFor(Function() Marker(s, s.Data) = "scroll300"))
 
             ClickTray("3", "mousemove 57 27 click 1")
