@@ -122,19 +122,14 @@ Public Class FileViewerActionTests
             Assert.True(p.WaitForExit(30000))
             Assert.Equal(s.Home, File.ReadAllText(Path.Combine(s.Data, "home.txt")))
 
-            Dim sFile As String = Path.Combine(s.Data, "lied.mp3")
-            File.WriteAllText(sFile, "x")
-            p = s.Start("FileViewer.exe", "ADDLINK " & sFile)
-            Suite.ChooseHome()
-            Assert.True(p.WaitForExit(30000))
-            Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, "lied.txt")).Trim())
-
-            Dim sNote As String = Path.Combine(s.Data, "notiz")
-            File.WriteAllText(sNote, "x")
-            p = s.Start("FileViewer.exe", "ADDLINK " & sNote)
-            Suite.ChooseHome()
-            Assert.True(p.WaitForExit(30000))
-            Assert.Equal(sNote, File.ReadAllText(Path.Combine(s.Home, "notiz.txt")).Trim())
+            For Each sName As String In {"lied.mp3", "notiz"}
+                Dim sFile As String = Path.Combine(s.Data, sName)
+                File.WriteAllText(sFile, "x")
+                p = s.Start("FileViewer.exe", "ADDLINK " & sFile)
+                Suite.ChooseHome()
+                Assert.True(p.WaitForExit(30000))
+                Assert.Equal(sFile, File.ReadAllText(Path.Combine(s.Home, Path.GetFileNameWithoutExtension(sName) & ".txt")).Trim())
+            Next
 
             p = s.Start("FileViewer.exe", "DOADDSTARTFOLDER")
             Suite.ChooseHome()
