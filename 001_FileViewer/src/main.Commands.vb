@@ -44,7 +44,6 @@ Partial Module main
                 ' Resorcen in den Temppfad kopieren
                 initResources(sTempPath)
 
-                Dim loopTo As Integer
                 Dim n As Integer
                 Dim sCmd As String = ""
                 Dim sParam As String = ""
@@ -54,8 +53,7 @@ Partial Module main
                 ' For an empty argument array UBound is -1, so the loop does not run and the
                 ' empty-command branch is taken. Arguments are rejoined with one space each, which
                 ' rebuilds unquoted paths that the shell split apart.
-                loopTo = UBound(CmdArgs)
-                For n = 0 To loopTo
+                For n = 0 To UBound(CmdArgs)
                     sCmd = sCmd & " " & CmdArgs(n)
                 Next
 
@@ -241,9 +239,9 @@ Partial Module main
                         GoOptions(sOptions, "DRIVE")
 
                     Case Is = "APPENDFILE"
-                        Dim sWav As String = sParam
-                        If File.Exists(sWav) Then
-                            Dim iInfo As New System.IO.FileInfo(sWav)
+                        Dim sFile As String = sParam
+                        If File.Exists(sFile) Then
+                            Dim iInfo As New System.IO.FileInfo(sFile)
                             ' Extensions other than .mp3, .m3u and .txt are passed over without a
                             ' message.
                             Select Case iInfo.Extension.ToLower
@@ -649,11 +647,11 @@ Partial Module main
                     Case Is = "RUNPROCESS"
                         Dim sProcess As String = sParam
                         If File.Exists(sProcess) Then
-                            Dim PlayMusic1 As New System.Diagnostics.Process()
-                            PlayMusic1.StartInfo.UseShellExecute = True
-                            PlayMusic1.StartInfo.RedirectStandardOutput = False
-                            PlayMusic1.StartInfo.FileName = sProcess
-                            PlayMusic1.Start()
+                            Dim pProcess As New System.Diagnostics.Process()
+                            pProcess.StartInfo.UseShellExecute = True
+                            pProcess.StartInfo.RedirectStandardOutput = False
+                            pProcess.StartInfo.FileName = sProcess
+                            pProcess.Start()
                         End If
 
                     ' The parameter may be "<number>,<path>". For example, "3,C:\m\a.mp3" gives
@@ -662,10 +660,10 @@ Partial Module main
                     Case Is = "RUNFILE"
                         Dim sPlayParam As String = ""
                         Dim FilePlay As String = sParam
-                        Dim FileParam As String = ""
+                        Dim sFileNumber As String = ""
                         If FilePlay.Contains(",") Then
                             If IsNumeric(FilePlay.Substring(0, FilePlay.IndexOf(","))) Then
-                                FileParam = FilePlay.Substring(0, FilePlay.IndexOf(","))
+                                sFileNumber = FilePlay.Substring(0, FilePlay.IndexOf(","))
                                 sPlayParam = FilePlay.Substring(FilePlay.IndexOf(",") + 1, FilePlay.Length - FilePlay.IndexOf(",") - 1)
                             Else
                                 sPlayParam = FilePlay
@@ -682,7 +680,7 @@ Partial Module main
                                 ' The file holds the number and the remembered temp name separated
                                 ' by a comma, for example "3,abc.". It is written before
                                 ' PlayList.exe is started.
-                                File.WriteAllText(sTempPath & "current.txt", FileParam & "," & sCurrentTempFile)
+                                File.WriteAllText(sTempPath & "current.txt", sFileNumber & "," & sCurrentTempFile)
                                 Dim prList As New Process()
                                 prList.StartInfo.UseShellExecute = True
                                 prList.StartInfo.RedirectStandardOutput = False
@@ -831,12 +829,12 @@ Partial Module main
                                 writer.WriteLine("[html]")
                                 writer.Flush()
                             End Using
-                            Dim PlayMusic1 As New System.Diagnostics.Process()
-                            PlayMusic1.StartInfo.UseShellExecute = True
-                            PlayMusic1.StartInfo.RedirectStandardOutput = False
-                            PlayMusic1.StartInfo.FileName = System.Environment.GetFolderPath(Environment.SpecialFolder.System) & "\notepad.exe"
-                            PlayMusic1.StartInfo.Arguments = """" & sNewFile & """"
-                            PlayMusic1.Start()
+                            Dim pNotepad As New System.Diagnostics.Process()
+                            pNotepad.StartInfo.UseShellExecute = True
+                            pNotepad.StartInfo.RedirectStandardOutput = False
+                            pNotepad.StartInfo.FileName = System.Environment.GetFolderPath(Environment.SpecialFolder.System) & "\notepad.exe"
+                            pNotepad.StartInfo.Arguments = """" & sNewFile & """"
+                            pNotepad.Start()
                         End If
 
                     Case Is = "DOSTOP"

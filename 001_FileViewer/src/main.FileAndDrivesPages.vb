@@ -21,7 +21,7 @@ Partial Module main
 
         Dim sPicture As String
 
-        Dim ext As String
+        Dim sGimp As String
 
         sHTAFile = sTempPath & sMyName & ".hta"
 
@@ -88,8 +88,8 @@ Partial Module main
 
                 Case ".jpg", ".png", ".bmp"
 
-                    ext = GetValue("Gimp")
-                    If System.IO.File.Exists(ext) Then
+                    sGimp = GetValue("Gimp")
+                    If System.IO.File.Exists(sGimp) Then
                         sb.AppendLine("&nbsp;<a href=" & g & "#@" & g & " onClick=" & g & "DoGimp('" & EscapeScriptString(sFileName) & "')" & g & ">Gimp</a>")
                     End If
 
@@ -211,7 +211,7 @@ Partial Module main
     Private Sub WriteRoot(ByRef sb As System.Text.StringBuilder)
         Dim sFolder As String = ""
 
-        Dim s As String
+        Dim sFree As String
         Dim d As System.IO.DriveInfo
 
         If (sFolderBackGroundColor.ToLower = "white") Then
@@ -236,9 +236,9 @@ Partial Module main
         For Each d In System.IO.DriveInfo.GetDrives()
             If System.IO.Directory.Exists(d.Name) Then
 
-                s = ""
+                sFree = ""
                 Try
-                    s = MakeNiceSize(d.AvailableFreeSpace, "auto").ToString.Replace(" ", "&nbsp;")
+                    sFree = MakeNiceSize(d.AvailableFreeSpace, "auto").Replace(" ", "&nbsp;")
                 Catch
                     ' fehler abfangen
                 End Try
@@ -251,14 +251,14 @@ Partial Module main
 
                     sb.AppendLine("<h2><a href=" & g & "#@" & g & " onClick=" & g & "GoDirClose('" & JsArg(d.Name) & "')" & g & ">")
 
-                    sb.AppendLine(sFolder & System.Net.WebUtility.HtmlEncode(d.VolumeLabel) & "&nbsp;(" & d.Name.ToString.Replace("\", "") & ")</a></h2>")
+                    sb.AppendLine(sFolder & System.Net.WebUtility.HtmlEncode(d.VolumeLabel) & "&nbsp;(" & d.Name.Replace("\", "") & ")</a></h2>")
 
                     sb.AppendLine("</td>")
 
                     sb.AppendLine("<td width=" & g & "40%" & g & " align=" & g & "right" & g & ">")
 
                     ' übrig
-                    sb.AppendLine("<p>" & s & "&nbsp;Frei</p>")
+                    sb.AppendLine("<p>" & sFree & "&nbsp;Frei</p>")
 
                     sb.AppendLine("</td>")
 

@@ -28,8 +28,7 @@ Partial Module main
     ''' </summary>
     Private Function GetBool(ByVal sValue As String) As Boolean
 
-        Dim sFunctionValue As String = sValue.ToLower
-        Select Case sFunctionValue
+        Select Case sValue.ToLower
             Case "1", "yes", "ja", "true", "si"
                 Return True
             Case Else
@@ -205,10 +204,9 @@ Partial Module main
             For Each sLine In aArray
 
                 sTemp = sLine
-                Dim bFirstTime = True
-                ' The test amounts to whether the line starts with "URL" in any case. The last
-                ' such line wins, and no match returns "".
-                If bFirstTime = sTemp.ToUpper.StartsWith("URL") Then
+                ' A line starting with "URL" in any case. The last such line wins, and no match
+                ' returns "".
+                If sTemp.ToUpper.StartsWith("URL") Then
                     If sTemp.IndexOf("=") >= 0 Then
                         ' The target is everything after the first "=".
                         sUrlTarget = sTemp.Substring(sTemp.IndexOf("=") + 1, sTemp.Length - sTemp.IndexOf("=") - 1)
@@ -226,15 +224,12 @@ Partial Module main
     End Function
 
     Private Function GetBinaryFile(ByVal sFileName As String) As String
-        Dim sResult As String = ""
         Dim oFileStream As New FileStream(sFileName, FileMode.Open, FileAccess.Read)
         Dim oBinaryReader As New BinaryReader(oFileStream)
         Dim oFileInfo As New FileInfo(sFileName)
-        Dim iStart As Integer = 0
-        oFileStream.Position = iStart
+        oFileStream.Position = 0
         ' Returns the whole file as one string decoded by BinaryReader's default UTF-8.
-        Dim sValue As String = New String(oBinaryReader.ReadChars(oFileInfo.Length))
-        sResult = sValue
+        Dim sResult As String = New String(oBinaryReader.ReadChars(oFileInfo.Length))
         oBinaryReader.Close()
         oFileStream.Close()
         Return sResult

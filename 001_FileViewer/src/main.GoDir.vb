@@ -75,21 +75,21 @@ Partial Module main
                 End If
             End If
 
-            Dim sBlack As String = ""
-            Dim sWhite As String = ""
+            Dim sSearchIcon As String = ""
+            Dim sTopIcon As String = ""
             If sFolderBackGroundColor.ToLower = "white" Then
-                sBlack = "<img src=" & Chr(34) & "sb.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
-                sWhite = "<img src=" & Chr(34) & "tb.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sSearchIcon = "<img src=" & Chr(34) & "sb.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sTopIcon = "<img src=" & Chr(34) & "tb.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
                 sIconUp = "<img src=" & Chr(34) & "upb.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Übergeordnetes Verzeichnis" & Chr(34) & ">"
                 sIconDir = "<img src=" & Chr(34) & "dirb.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Ordner" & Chr(34) & ">"
             ElseIf sFolderTextColor.ToLower = "black" Then
-                sBlack = "<img src=" & Chr(34) & "sb.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
-                sWhite = "<img src=" & Chr(34) & "tb.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sSearchIcon = "<img src=" & Chr(34) & "sb.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sTopIcon = "<img src=" & Chr(34) & "tb.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
                 sIconUp = "<img src=" & Chr(34) & "upb.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Übergeordnetes Verzeichnis" & Chr(34) & ">"
                 sIconDir = "<img src=" & Chr(34) & "dirb.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Ordner" & Chr(34) & ">"
             Else
-                sBlack = "<img src=" & Chr(34) & "sw.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
-                sWhite = "<img src=" & Chr(34) & "tw.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sSearchIcon = "<img src=" & Chr(34) & "sw.png" & Chr(34) & " width=" & Chr(34) & "30" & Chr(34) & " height=" & Chr(34) & "30" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
+                sTopIcon = "<img src=" & Chr(34) & "tw.png" & Chr(34) & " width=" & Chr(34) & "25" & Chr(34) & " height=" & Chr(34) & "25" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & ">"
                 sIconUp = "<img src=" & Chr(34) & "upw.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Übergeordnetes Verzeichnis" & Chr(34) & ">"
                 sIconDir = "<img src=" & Chr(34) & "dirw.png" & Chr(34) & " width=" & Chr(34) & "32" & Chr(34) & " height=" & Chr(34) & "32" & Chr(34) & "  border=" & Chr(34) & "0" & Chr(34) & " title=" & Chr(34) & "Ordner" & Chr(34) & ">"
             End If
@@ -151,7 +151,7 @@ Partial Module main
 
                         sAll.AppendLine("<form id=" & Chr(34) & "myForm" & Chr(34) & " name=" & Chr(34) & "myForm" & Chr(34) & " action=" & Chr(34) & "" & Chr(34) & " method=" & Chr(34) & "get" & Chr(34) & " onSubmit=" & Chr(34) & "DoCmd('" & JsArg(sPath) & "?'+myForm.Eingabe.value)" & Chr(34) & ">")
                         sAll.AppendLine("Suche <input style=" & Chr(34) & "font-size: 20px;" & Chr(34) & " type=" & Chr(34) & "text" & Chr(34) & " name=" & Chr(34) & "Eingabe" & Chr(34) & " id=" & Chr(34) & "Eingabe" & Chr(34) & " value=" & Chr(34) & "" & Chr(34) & " onfocus=" & Chr(34) & "myForm.Eingabe.select()" & Chr(34) & " />")
-                        sAll.AppendLine("&nbsp;&nbsp;&nbsp;<a href=" & Chr(34) & "#" & Chr(34) & " onClick=" & Chr(34) & "DoCmd('" & JsArg(sPath) & "?'+myForm.Eingabe.value)" & Chr(34) & ">" & sBlack & "</a>")
+                        sAll.AppendLine("&nbsp;&nbsp;&nbsp;<a href=" & Chr(34) & "#" & Chr(34) & " onClick=" & Chr(34) & "DoCmd('" & JsArg(sPath) & "?'+myForm.Eingabe.value)" & Chr(34) & ">" & sSearchIcon & "</a>")
                         sAll.AppendLine("</form>")
 
                     End If
@@ -164,7 +164,6 @@ Partial Module main
                 ''''''''''''''''''''''''''''''
                 If Directory.Exists(sPath) Then
                     Dim sOldPath As String = GetValue("CurrentPath")
-                    Dim sMySearchPattern As String = "*"
                     Dim di As New DirectoryInfo(sPath)
                     SetValue("OldPath", sOldPath)
                     SetValue("CurrentPath", sPath)
@@ -250,7 +249,7 @@ Partial Module main
                         sAll.AppendLine("<p>")
                         sAll.AppendLine("<hr>")
                         ' Optionen Anzeigen
-                        sAll.AppendLine("<a href=" & Chr(34) & "#_top" & Chr(34) & " name=" & Chr(34) & "optionen" & Chr(34) & ">" + sWhite + "</a>")
+                        sAll.AppendLine("<a href=" & Chr(34) & "#_top" & Chr(34) & " name=" & Chr(34) & "optionen" & Chr(34) & ">" + sTopIcon + "</a>")
                         sAll.AppendLine("&nbsp;<a href=" & Chr(34) & "#@" & Chr(34) & " onClick=" & Chr(34) & "DoHelp()" & Chr(34) & ">Hilfe</a>")
 
                         If bFolderProtected = False Then

@@ -365,14 +365,14 @@ Partial Module main
                 Dim sGimpExe As String = ""
                 sGimpExe = GetValue("gimp")
                 If (File.Exists(sGimpExe) = False) Then
-                    Using fsData As New OpenFileDialog
-                        fsData.Title = "Pfad zum Programm Gimp eingeben"
-                        fsData.ShowDialog()
+                    Using dlgGimp As New OpenFileDialog
+                        dlgGimp.Title = "Pfad zum Programm Gimp eingeben"
+                        dlgGimp.ShowDialog()
                         ' Cancelling the dialog leaves FileName empty, so nothing is saved and the
                         ' check below skips the start.
-                        If (fsData.FileName.Length > 0) Then
-                            SetValue("gimp", fsData.FileName)
-                            sGimpExe = fsData.FileName
+                        If (dlgGimp.FileName.Length > 0) Then
+                            SetValue("gimp", dlgGimp.FileName)
+                            sGimpExe = dlgGimp.FileName
                         End If
                     End Using
                 End If

@@ -309,7 +309,6 @@ Partial Module main
 
     Private Function VbsEscape(ByVal s As String) As String
         If s Is Nothing Then Return s
-        Dim q As String = CStr(g)
-        Return s.Replace(q, q & q).Replace(vbCr, "").Replace(vbLf, "")
+        Return s.Replace(g, g & g).Replace(vbCr, "").Replace(vbLf, "")
     End Function
 End Module

@@ -54,15 +54,14 @@ Partial Module main
         End If
 
         ' die einzelnen Dateien und Ordner holen
-        Dim di1 As DirectoryInfo() = Nothing
+        Dim directories As DirectoryInfo() = Nothing
         Dim fis As FileInfo() = Nothing
         Dim sMessage As String = ""
-        Dim sPattern As String = ""
         ' AllDirectories searches the whole subtree, so the count and the list include files in
         ' every subfolder. If one subfolder cannot be read, the call throws, and the whole listing
         ' is replaced by the error text below.
         Dim searchDepth As System.IO.SearchOption = System.IO.SearchOption.AllDirectories
-        Dim sAltePath As String = "*"
+        Dim sPattern As String = "*"
 
         If sCurrentSearch <> "" Then
             '-------------------------------------------------------------------------
@@ -74,12 +73,12 @@ Partial Module main
                 ' becomes "C:\Music" and the pattern becomes "*.mp3". Without a "?", the pattern
                 ' stays "*".
                 sPath = sCurrentSearch.Substring(0, sCurrentSearch.IndexOf("?"))
-                sAltePath = sCurrentSearch.Substring(sCurrentSearch.IndexOf("?") + 1, sCurrentSearch.Length - sCurrentSearch.IndexOf("?") - 1)
+                sPattern = sCurrentSearch.Substring(sCurrentSearch.IndexOf("?") + 1, sCurrentSearch.Length - sCurrentSearch.IndexOf("?") - 1)
             End If
             ' A trailing "?" with nothing after it leaves an empty pattern, so it falls back to
             ' matching everything.
-            If sAltePath.Length = 0 Then
-                sAltePath = "*"
+            If sPattern.Length = 0 Then
+                sPattern = "*"
             End If
             ' The last search is stored so it can be offered again. An empty value clears it when
             ' this page is not a search.
@@ -92,8 +91,8 @@ Partial Module main
         Try
 
             ' die einzelnen Dateien und Ordner holen
-            di1 = di.GetDirectories(sAltePath, searchDepth)
-            fis = di.GetFiles(sAltePath, searchDepth)
+            directories = di.GetDirectories(sPattern, searchDepth)
+            fis = di.GetFiles(sPattern, searchDepth)
             ' The count covers every matching file in the subtree, not only the top folder.
             sb.AppendLine("<h1>" & fis.Length & " Dateien</h1><hr />")
             '---------------------------------------------------------------------
@@ -335,11 +334,8 @@ Partial Module main
 
         sb.AppendLine("<H1>Datei Browser</H1>")
 
-        Dim s As String = ""
         Dim sTopIcon As String = ""
 
-        s = "<img src=" & g & "sb.png" & g & " width=" & g & "30" & g & " height=" & g & "30" & g & _
-        " " & " border=" & g & "0" & g & ">"
         sTopIcon = "<img src=" & g & "tb.png" & g & " width=" & g & "25" & g & " height=" & g & "25" & g & _
      " " & " border=" & g & "0" & g & ">"
 

@@ -7,7 +7,6 @@ Partial Module main
 
   '==========================================================================================================
   Private Sub WriteStart(ByRef sb As System.Text.StringBuilder, path As String)
-    Dim f As String = sMyPath & sMyName & ".ini"
     Dim sCurrentPath As String
     Dim sTotal As String
     Dim sTyp As String
@@ -62,15 +61,15 @@ Partial Module main
       aLines = Split(sTotal, Environment.NewLine)
       sDisplayName = ""
       sStyle = ""
-      ' Leading spaces are stripped one at a time by jumping between bb and aa. An all-space line
-      ' ends up empty.
+      ' Leading spaces are stripped one at a time by jumping between StripSpace and TestSpace. An
+      ' all-space line ends up empty.
       For Each sTempLine As String In aLines
         sTyp = sTempLine
-        GoTo aa
-bb:
+        GoTo TestSpace
+StripSpace:
         sTyp = sTyp.Substring(1, sTyp.Length - 1)
-aa:
-        If sTyp.StartsWith(" ") = True Then GoTo bb
+TestSpace:
+        If sTyp.StartsWith(" ") = True Then GoTo StripSpace
         ' Tabs are removed anywhere in the line, not only at the start.
         sTyp = sTyp.Replace(vbTab, "")
 
