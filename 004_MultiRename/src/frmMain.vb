@@ -12,15 +12,15 @@ Public Class frmMain
         Dim nCount As Integer = 0
         If lstFiles.Items.Count > 0 Then
             For i As Integer = 0 To lstFiles.Items.Count - 1
-                Dim sNew As String = lstFiles.Items(i).Value
-                Dim sOld As String = lstFiles.Items(i).Display
+                Dim sOld As String = lstFiles.Items(i).Value
+                Dim sNew As String = lstFiles.Items(i).Display
                 Try
                     ' Files whose proposed name equals the current one are skipped and not
                     ' counted.
-                    If Not sNew = Path.Combine(sPath, sOld) Then
+                    If Not sOld = Path.Combine(sPath, sNew) Then
                         ' Value holds the current full path and Display the proposed name with
                         ' extension. RenameFile takes a full path plus a bare file name.
-                        My.Computer.FileSystem.RenameFile(sNew, sOld)
+                        My.Computer.FileSystem.RenameFile(sOld, sNew)
                         nCount += 1
                     End If
                 Catch ex As Exception
