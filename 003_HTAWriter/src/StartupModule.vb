@@ -279,7 +279,7 @@ Module StartupModule
             myProcess.StartInfo.UseShellExecute = True
             myProcess.StartInfo.RedirectStandardOutput = False
             myProcess.StartInfo.FileName = "C:\Windows\System32\mshta.exe"
-            myProcess.StartInfo.Arguments = Chr(34) & sFileName & Chr(34)
+            myProcess.StartInfo.Arguments = q & sFileName & q
             myProcess.Start()
         End If
 
@@ -374,35 +374,35 @@ Module StartupModule
     End Sub
 
     Public Function MakeNiceSize(ByVal size As Double, Optional ByVal mode As String = "auto")
-        Dim riffs(6) As String
-        Dim riffcount As Integer = 0
+        Dim powers(6) As String
+        Dim cnt As Integer = 0
 
-        riffs(0) = "B"
-        riffs(1) = "KB"
-        riffs(2) = "MB"
-        riffs(3) = "GB"
-        riffs(4) = "TB"
-        riffs(5) = "PB"
-        riffs(6) = "EB"
+        powers(0) = "B"
+        powers(1) = "KB"
+        powers(2) = "MB"
+        powers(3) = "GB"
+        powers(4) = "TB"
+        powers(5) = "PB"
+        powers(6) = "EB"
 
         If mode = "auto" Then
             While size >= 1024
                 size = size / 1024
-                riffcount = riffcount + 1
+                cnt = cnt + 1
             End While
 
-            Return Math.Round(size, 2).ToString("00.00") & " " & riffs(riffcount)
+            Return Math.Round(size, 2).ToString("00.00") & " " & powers(cnt)
         ElseIf mode <> "auto" Then
-            If riffs.Contains(mode) Then
-                While riffs(riffcount) <> mode
+            If powers.Contains(mode) Then
+                While powers(cnt) <> mode
                     size = size / 1024
-                    riffcount = riffcount + 1
+                    cnt = cnt + 1
                 End While
             Else
                 Return False
             End If
 
-            Return Math.Round(size, 2).ToString("00.00") & " " & riffs(riffcount)
+            Return Math.Round(size, 2).ToString("00.00") & " " & powers(cnt)
         End If
 
         Return False
