@@ -43,22 +43,22 @@ Public Class frmPlayList
             Exit Sub
         End If
 
-        Dim vtProcess() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("vlc")
+        Dim pVlc() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("vlc")
 
-        If vtProcess.Length > 0 Then
+        If pVlc.Length > 0 Then
             ' Empty after a new list loads, so the first tick records the current title as the
             ' baseline.
             If sTitle.Length = 0 Then
-                sTitle = vtProcess(0).MainWindowTitle
+                sTitle = pVlc(0).MainWindowTitle
                 If sTitle = "VLC media player" Then
                     IO.File.WriteAllText(sTempFile & "tmp", "mark0")
                     Threading.Thread.Sleep(1000)
                     bEnde = True
                 End If
             Else
-                If vtProcess(0).MainWindowTitle <> sTitle Then
+                If pVlc(0).MainWindowTitle <> sTitle Then
 
-                    If vtProcess(0).MainWindowTitle = "VLC media player" Then
+                    If pVlc(0).MainWindowTitle = "VLC media player" Then
                         If bPlayRandom Then
                             Dim rRnd As New Random()
                             lbPlaylist.SelectedIndex = rRnd.Next(0, lbPlaylist.Items.Count)
@@ -85,10 +85,10 @@ Public Class frmPlayList
                     End If
 
                 End If
-                sTitle = vtProcess(0).MainWindowTitle
+                sTitle = pVlc(0).MainWindowTitle
             End If
 
-            Dim sCaption As String = vtProcess(0).MainWindowTitle
+            Dim sCaption As String = pVlc(0).MainWindowTitle
             sCaption = sCaption.Replace(" - VLC media player", "")
 
             Label1.Text = sCaption
@@ -218,7 +218,7 @@ Public Class frmPlayList
         End If
     End Sub
 
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmPlayList_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error Resume Next
 
         ' Closing frmStartUp exits the whole application.
@@ -235,7 +235,7 @@ Public Class frmPlayList
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmPlayList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Size = New System.Drawing.Point(750, 450)
         ' Bottom-right corner of the primary working area.
         Me.Location = New System.Drawing.Point(My.Computer.Screen.WorkingArea.Width - Me.Width, My.Computer.Screen.WorkingArea.Height - Me.Height)

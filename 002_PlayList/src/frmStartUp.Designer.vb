@@ -24,7 +24,7 @@ Partial Class frmStartUp
     Private Sub InitializeComponent()
         Me.SuspendLayout()
         '
-        'Form2
+        'frmStartUp
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font

@@ -3,7 +3,7 @@ Public Class frmStartUp
     ''' <summary>
     ''' Ends the application when this hidden form closes.
     ''' </summary>
-    Private Sub Form2_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmStartUp_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Application.Exit()
 
     End Sub
@@ -12,7 +12,7 @@ Public Class frmStartUp
         frmPlayList.bEnde = True
     End Sub
 
-    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmStartUp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         On Error Resume Next
         ' Show runs the playlist's Load handler; the window then stays hidden.
         frmPlayList.Show()
